@@ -862,7 +862,7 @@ Module DatabaseFn
                     ' case-insensitive match, so "Name" finds it.
                     While reader.Read()
                         'get the table name
-                        result.Add(SafeItem(reader, "Name", ""))
+                        result.Add(SafeItem(CType(reader, DbDataReader), "Name", ""))
                     End While
 
                 End Using
@@ -1220,6 +1220,7 @@ Module DatabaseFn
         Dim statements = SplitSqlStatements(sqlScript)
 
         'Cycle through each SQL statement and execute it
+        Dim sql As String
         For Each sql In statements
             ' The script is split at lines holding only GO, in any case, with an optional count
             ' and an optional trailing "--" comment. A count after GO does not repeat the batch.
@@ -1775,7 +1776,7 @@ Module DatabaseFn
 
                     While Await reader.ReadAsync()
                         'get the table name
-                        result.Add(SafeItem(reader, "Name", ""))
+                        result.Add(SafeItem(CType(reader, DbDataReader), "Name", ""))
                     End While
 
                 End Using

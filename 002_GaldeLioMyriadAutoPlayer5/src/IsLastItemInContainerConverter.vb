@@ -14,7 +14,7 @@ Public Class IsLastItemInContainerConverter
     ''' </summary>
     Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
         Dim obj = CType(value, DependencyObject)
-        Dim itemsControl = ItemsControl.ItemsControlFromItemContainer(obj)
+        Dim itemsControl As ItemsControl = ItemsControl.ItemsControlFromItemContainer(obj)
         ' An element that is not a generated item container has no owning ItemsControl and counts
         ' as not last.
         If itemsControl Is Nothing Then
