@@ -90,6 +90,9 @@ Partial Class AutoPlayerSettingsWindow
 
     Private ReadOnly _WindowWatcher As Object = New GaldeLio.Common5.Metrics.WindowWatcher(Me)
 
+    ' The tabs' DataContext (the XAML's DataProvider resource), joined to this window's settings.
+    Private _DataProvider As AutoPlayerSettingsDataProvider
+
     '=====================================================================-
     ' Constructor
     Public Sub New(profileName As String, ByRef flags As DisplaySettingsFlags)
@@ -137,6 +140,10 @@ Partial Class AutoPlayerSettingsWindow
         ' The checkbox is not bound. It is read from Profiles here and written back only on
         ' OK.
         MultiProfilesEnabledCheckbox.IsChecked = Profiles.IsMultiProfilesEnabled
+
+        ' The tabs bind to the DataProvider, which now shows the settings loaded above.
+        _DataProvider = DirectCast(DirectCast(Content, FrameworkElement).FindResource("DataProvider"), AutoPlayerSettingsDataProvider)
+        _DataProvider.SettingsWindow = Me
     End Sub
 
     ''' <summary>
@@ -239,6 +246,7 @@ Partial Class AutoPlayerSettingsWindow
             ' changes stored and the dialog open.
             If Not _PlayoutSettings.SaveProfile() Then Exit Sub
             If Not Me._SharedSettings.SaveProfile() Then Exit Sub
+            _DataProvider.Startup.Save()
 
             ' The watcher hears of OK only after both saves succeed. Setting DialogResult then
             ' closes the window.
