@@ -259,10 +259,11 @@ Partial Class AutoPlayerSettingsWindow
     End Sub
 
     ''' <summary>
-    ''' Only notifies the watcher. Nothing loaded into this window is saved.
+    ''' Notifies the watcher and closes the window. Nothing loaded into this window is saved.
     ''' </summary>
     Private Sub CancelButton_Click(sender As Object, e As RoutedEventArgs) Handles CancelButton.Click
         _WindowWatcher.UserClickedCancel()
+        DialogResult = False
     End Sub
 
     Public ReadOnly Property SelectDatabaseCommand As DelegateCommand

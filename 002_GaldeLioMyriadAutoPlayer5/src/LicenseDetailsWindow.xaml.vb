@@ -182,6 +182,9 @@ Friend Class LicenseDetailsWindow : Implements INotifyPropertyChanged
 
         With _LicenseManager
         End With
+
+        ' Starts the per-run countdown of an evaluation licence as the window opens.
+        CheckEvaluationExpiry()
     End Sub
 
     Private Sub CheckEvaluationExpiry()
