@@ -41,7 +41,8 @@ Public Class AutoPlayerEngine
             Right = fRight
         End Sub
     End Class
-    Public Property Dispatcher As Dispatcher
+    ''' <summary>The UI thread's context, which PropertyChanged is raised on.</summary>
+    Public Property Dispatcher As SynchronizationContext
     Private mbFading As Boolean
 
 #Region " Properties "
@@ -186,9 +187,10 @@ Public Class AutoPlayerEngine
             ' has been replaced.
             If mCurrentImage IsNot Nothing Then mCurrentImage.Dispose()
             mCurrentImage = value
-            ' PropertyChanged is marshalled to the Dispatcher thread because these setters run
-            ' on timer and task threads. Dispatcher must be assigned before the engine starts.
-            Dispatcher.Invoke(Sub() RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("CurrentImage")))
+            ' PropertyChanged is marshalled to the UI thread through Dispatcher because these
+            ' setters run on timer and task threads. Dispatcher must be assigned before the engine
+            ' starts.
+            Dispatcher.Send(Sub() RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("CurrentImage")), Nothing)
         End Set
     End Property
 
@@ -200,7 +202,7 @@ Public Class AutoPlayerEngine
             If value = _NowPlayingText Then Return
             _NowPlayingText = value
 
-            Dispatcher.Invoke(Sub() RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("NowPlayingText")))
+            Dispatcher.Send(Sub() RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("NowPlayingText")), Nothing)
         End Set
     End Property
 
@@ -212,7 +214,7 @@ Public Class AutoPlayerEngine
             If value = _NextToPlayText Then Return
             _NextToPlayText = value
 
-            Dispatcher.Invoke(Sub() RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("NextToPlayText")))
+            Dispatcher.Send(Sub() RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("NextToPlayText")), Nothing)
         End Set
     End Property
 
@@ -224,7 +226,7 @@ Public Class AutoPlayerEngine
             If value = _CanPlay Then Return
             _CanPlay = value
 
-            Dispatcher.Invoke(Sub() RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("CanPlay")))
+            Dispatcher.Send(Sub() RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("CanPlay")), Nothing)
         End Set
     End Property
 
@@ -239,7 +241,7 @@ Public Class AutoPlayerEngine
 
             _CanEject = value
 
-            Dispatcher.Invoke(Sub() RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("CanEject")))
+            Dispatcher.Send(Sub() RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("CanEject")), Nothing)
         End Set
     End Property
 
@@ -339,10 +341,10 @@ Public Class AutoPlayerEngine
 
             _State = value
 
-            Dispatcher.Invoke(Sub()
-                                  RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("State"))
-                                  RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("StateDescription"))
-                              End Sub)
+            Dispatcher.Send(Sub()
+                                RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("State"))
+                                RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("StateDescription"))
+                            End Sub, Nothing)
         End Set
     End Property
 

@@ -6,14 +6,14 @@ Imports GaldeLio.MyriadMediaEngineCore5
 ''' Process-wide shared state. Each property stays Nothing until something assigns it, so any code
 ''' that reads one relies on startup having set it first.
 ''' </summary>
-Public Class AutoPlayerGlobal
-    Shared Property MyriadDatabase As MyriadDatabase
-    Shared Property MyriadSharedSettings As SharedSettings
-    Shared Property MyriadPlayoutSettings As PlayoutSettingsCore
-    Shared Property MyriadMediaEngine As MediaEngine
-    Shared Property MediaPlayer As MediaPlayerLocal
-    Shared Property MediaEngineSettings As MediaEngineSettings
-    Shared Property ScheduleItems As AutoPlayerItemCollection
-    Shared Property AutoPlayerEngine As AutoPlayerEngine
+Public Module AutoPlayerGlobal
+    Property MyriadDatabase As MyriadDatabase
+    Property MyriadSharedSettings As SharedSettings
+    Property MyriadPlayoutSettings As PlayoutSettingsCore
+    Property MyriadMediaEngine As MediaEngine
+    Property MediaPlayer As MediaPlayerLocal
+    Property MediaEngineSettings As MediaEngineSettings
+    Property ScheduleItems As AutoPlayerItemCollection
+    Property AutoPlayerEngine As AutoPlayerEngine
 
-End Class
+End Module

@@ -209,20 +209,20 @@ Public Class AutoPlayerSettings
                 End If
             End If
 
-            nodItemProperty = nodScheduleItem.SelectSingleNode("SecondInHour")
-            If nodItemProperty IsNot Nothing Then
-                If Val(nodItemProperty.InnerText) >= 0 And Val(nodItemProperty.InnerText) < SecondsInWeek Then
-                    siItem.StartTime.SecondInHour = Val(nodItemProperty.InnerText)
-                Else
-                    bValidated = False
-                End If
-            End If
-
             nodItemProperty = nodScheduleItem.SelectSingleNode("Hour")
             If nodItemProperty IsNot Nothing Then
                 ' Valid hours are 0 to 167.
                 If Val(nodItemProperty.InnerText) >= 0 And Val(nodItemProperty.InnerText) <= (24 * 7 - 1) Then
                     siItem.StartTime.HourInWeek = CInt(Val(nodItemProperty.InnerText))
+                Else
+                    bValidated = False
+                End If
+            End If
+
+            nodItemProperty = nodScheduleItem.SelectSingleNode("SecondInHour")
+            If nodItemProperty IsNot Nothing Then
+                If Val(nodItemProperty.InnerText) >= 0 And Val(nodItemProperty.InnerText) < SecondsInWeek Then
+                    siItem.StartTime.SecondInHour = Val(nodItemProperty.InnerText)
                 Else
                     bValidated = False
                 End If

@@ -11,6 +11,9 @@ Module modAutoPlayer5
     Public Const AppRegPrinoVikKey As String = "SOFTWARE\PrinoVik"
     Public Const AppRegLicenseBaseKey As String = "SOFTWARE\PrinoVik\Licenses"
 
+    Public Const HOUR_IN_SEC As Integer = 3600
+    Public Const SecondsInWeek As Integer = 7 * 24 * HOUR_IN_SEC
+
     ''' <summary>
     ''' Every slot holds Nothing until GetDayOfWeekNames runs. The names are a snapshot of the
     ''' culture at that call.

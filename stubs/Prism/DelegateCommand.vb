@@ -52,8 +52,12 @@ Namespace Prism.Commands
             mExecute = executeMethod
         End Sub
 
+        Public Overloads Sub Execute(parameter As T)
+            mExecute(parameter)
+        End Sub
+
         Protected Overrides Sub Execute(parameter As Object)
-            mExecute(CType(parameter, T))
+            Execute(CType(parameter, T))
         End Sub
 
     End Class

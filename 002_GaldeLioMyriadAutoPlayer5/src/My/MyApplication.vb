@@ -26,7 +26,7 @@ Partial Friend Class MyApplication
     Public AppMetrics As Metrics = New Metrics
 
     Public MainSplash As GaldeLio.Common5.SplashScreen
-    Private mWindowsApplication As System.Windows.Application
+    Private mWindowsApplication As Object
 
     Dim mVolume As Integer = 100
 
@@ -272,7 +272,7 @@ Partial Friend Class MyApplication
         Dim DebugText As String = "---------------- Application Started ----------------"
         BRDebug.Append(DebugText, DebugMode.Normal, DebugIndent.None)
 
-        Dim myDayOfWeekNames = GetDayOfWeekNames()
+        GetDayOfWeekNames()
 
         AutoPlayerGlobal.ScheduleItems = New AutoPlayerItemCollection()
 
@@ -802,9 +802,13 @@ Partial Friend Class MyApplication
     End Function
 
     Private Async Sub MyApplication_Shutdown(sender As Object, e As EventArgs) Handles Me.Shutdown
+        Await ShutdownAsync()
+    End Sub
 
-        ' This does not actually seem to be called when the Application closes,
-        ' Instead the Code of the Main Window is used
+    ''' <summary>
+    ''' The main window runs this when it closes, as the Shutdown event comes too late to wait for it.
+    ''' </summary>
+    Friend Async Function ShutdownAsync() As Task
 
         If Me._LicenseManager IsNot Nothing Then
             ' Licensing is shut down first so that background authentication stops before anything
@@ -852,7 +856,7 @@ Partial Friend Class MyApplication
         Dim DebugText As String = "---------------- Application Closing ----------------"
         BRDebug.Append(DebugText, DebugMode.Normal, DebugIndent.None)
 
-    End Sub
+    End Function
 
 
 End Class
