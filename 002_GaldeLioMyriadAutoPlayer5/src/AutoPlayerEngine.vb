@@ -280,7 +280,7 @@ Public Class AutoPlayerEngine
 
     Public ReadOnly Property TimeRemaining As TimeSpan
         Get
-            Return TotalLength - mPlayer.State.PlayedTimeActual
+            Return TotalLength - TimePlayed
         End Get
     End Property
 
@@ -684,7 +684,7 @@ Public Class AutoPlayerEngine
         Await Task.Run(
             Sub()
                 Dim sRootDir As String = Path.Combine(MyriadDatabase.FileLocations.AutoPlayer, "NowPlaying")
-                Dim sTemplateFilename As String = Path.Combine(sRootDir, "Template.htm")
+                Dim sTemplateFilename As String = Path.Combine(sRootDir, "template.htm")
                 Dim sTmpFilename As String = Path.Combine(sRootDir, "NowPlaying.tmp")
                 Dim sFilename As String = Path.Combine(sRootDir, "NowPlaying.htm")
                 Dim sImageFilename As String = Path.Combine(sRootDir, "NowPlaying.jpg")
