@@ -320,6 +320,7 @@ Public Class UListView
                             Dim fInfo As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(sPathPls)
                             ' Example: "Morning.pls" gives the title "Playlist: Morning".
                             .Title = "Playlist: " & fInfo.Name.Replace(fInfo.Extension, "")
+                            .PadFilename = sPathPls
                             .Duration = durTotalTime
                             .UIMoving = True
                         End With
