@@ -78,11 +78,11 @@ Public Class AutoPlayerItemCollection
     End Sub
 
     ''' <summary>
-    ''' The pinned items after position in the hour's items follow on from startSecond, each where
-    ''' the one before it ends, up to the next Fixed item.
+    ''' The pinned followers (items of one hour, in order) follow on from startSecond, each where the
+    ''' one before it ends, up to the next Fixed item.
     ''' </summary>
-    Private Shared Sub FollowOn(hourItems As List(Of AutoPlayerItem), position As Integer, startSecond As Double)
-        For Each follower As AutoPlayerItem In hourItems.Skip(position)
+    Private Shared Sub FollowOn(followers As List(Of AutoPlayerItem), startSecond As Double)
+        For Each follower As AutoPlayerItem In followers
             If follower.StartTime.Type = AutoPlayerItemTime.ItemStartType.Fixed Then Exit For
             follower.StartTime.SecondInWeek = CInt(startSecond)
             startSecond = EndSecond(follower)
@@ -95,8 +95,8 @@ Public Class AutoPlayerItemCollection
 
     ''' <summary>Closes the gap a removed item leaves: the pinned items after it move up to its start.</summary>
     Public Sub RepositionItemsAfterDelete(item As AutoPlayerItem)
-        Dim sameHour As List(Of AutoPlayerItem) = HourItems(item.StartTime.HourInWeek)
-        FollowOn(sameHour, sameHour.FindIndex(Function(i) i.StartTime.IndexInHour > item.StartTime.IndexInHour) And Integer.MaxValue, item.StartTime.SecondInWeek)
+        Dim followers = HourItems(item.StartTime.HourInWeek).Where(Function(i) i.StartTime.IndexInHour > item.StartTime.IndexInHour).ToList()
+        FollowOn(followers, item.StartTime.SecondInWeek)
     End Sub
 
     ''' <summary>
@@ -158,7 +158,7 @@ Public Class AutoPlayerItemCollection
         item.StartTime = New AutoPlayerItemTime With {.SecondInWeek = CInt(destination.StartTime.TotalSeconds), .Type = destination.StartType, .IndexInHour = destination.NewIndex}
         Dim followers As List(Of AutoPlayerItem) = HourItems(item.StartTime.HourInWeek).Where(Function(i) i.StartTime.IndexInHour >= destination.NewIndex).ToList()
         followers.ForEach(Sub(i) i.StartTime.IndexInHour += 1)
-        FollowOn(followers, 0, EndSecond(item))
+        FollowOn(followers, EndSecond(item))
         SyncLock mItems
             mItems.Add(item)
         End SyncLock
