@@ -10,7 +10,7 @@ Namespace Global.GaldeLio.Directory5
     End Class
 
     Public Class MyriadPermissions
-        Public ReadOnly Property Granted As New HashSet(Of String)
+        Friend ReadOnly Granted As New HashSet(Of String)
 
         Public Sub SyncMyriadPermissionsFromPermissions(permissions As PermissionsList)
             Granted.Clear()

@@ -146,7 +146,6 @@ End Namespace
 
 Namespace Global.GaldeLio.SmoothStream5
     Public Class SmoothStreamSettings
-        Public Property Enabled As Boolean
     End Class
 End Namespace
 

@@ -118,12 +118,10 @@ Public Class MediaPlayerLocal
     ''' <summary>List position at which the current list item began.</summary>
     Private mItemStart As TimeSpan
 
-    Public Property PlayerNumber As Integer
     ''' <summary>0 to 100.</summary>
     Public Property CurrentVolume As Single = 100
 
     Public Sub InitialisePlayer(playerNumber As Integer, settings As MediaEngineSettings.PlayerSettings, contentType As MediaItem.ContentTypesEnum, volume As Integer, smoothStream As SmoothStream5.SmoothStreamSettings)
-        Me.PlayerNumber = playerNumber
         CurrentVolume = volume
         SyncLock mLivePlayers
             mLivePlayers.Add(Me)

@@ -15,11 +15,10 @@ Public Class PlayoutSettingsCore
 
     Private mSettingsFile As String
 
-    Public ReadOnly Property SoftwareType As LocationInfo.SoftwareTypeEnum
     Public ReadOnly Property Startup As New StartupSettings
 
+    ''' <summary>Playout and AutoPlayer keep the same start-up settings for a profile.</summary>
     Public Sub New(softwareType As LocationInfo.SoftwareTypeEnum)
-        Me.SoftwareType = softwareType
     End Sub
 
     Public Function LoadProfile(profileName As String, createIfMissing As Boolean) As Boolean

@@ -99,15 +99,15 @@ Public Class PadView
         AddHandler player.MediaListChangedEvent, Sub(sender, e) RaiseEvent ListChanged(Me, New PadListChangedEventArgs)
     End Sub
 
-    Public Async Function LoadListFileAsync(fileName As String) As Task
+    ''' <summary>Done before it returns, as frmPad waits for it on the UI thread.</summary>
+    Public Function LoadListFileAsync(fileName As String) As Task
         Dim listFile As New ScheduledLogFile(MyriadDatabase, 0, True)
-        Await listFile.LoadFileAsync(fileName, Now, True, ScheduledLogFile.LoadPeriodEnum.Hour, -1.0F)
-        Dispatcher.Invoke(Sub()
-                              MediaListPlayer.Items.Clear()
-                              listFile.MediaItems.ForEach(AddressOf MediaListPlayer.Items.Add)
-                          End Sub)
+        listFile.LoadFileAsync(fileName, Now, True, ScheduledLogFile.LoadPeriodEnum.Hour, -1.0F).Wait()
+        MediaListPlayer.Items.Clear()
+        listFile.MediaItems.ForEach(AddressOf MediaListPlayer.Items.Add)
         mFileName = fileName
         RaiseEvent ListLoaded(Me, New ListFileEventArgs With {.FileName = fileName})
+        Return Task.CompletedTask
     End Function
 
     ''' <summary>Writes one "id,title" line an item; False when the file cannot be written.</summary>
@@ -128,9 +128,9 @@ Public Class PadView
         RaiseEvent ListCleared(Me, EventArgs.Empty)
     End Sub
 
-    Private Async Sub OpenList()
+    Private Sub OpenList()
         Dim dialog As New Microsoft.Win32.OpenFileDialog With {.Filter = "Playlist Files (*.cls)|*.cls|All Files (*.*)|*.*"}
-        If dialog.ShowDialog() = True Then Await LoadListFileAsync(dialog.FileName)
+        If dialog.ShowDialog() = True Then LoadListFileAsync(dialog.FileName)
     End Sub
 
     Private Sub SaveList()
@@ -141,11 +141,12 @@ Public Class PadView
 End Class
 
 Public Class MediaBrowserViewModel
+    Private mSelectedMediaId As Integer
+
     Public Property NumberRows As Integer
-    Public Property SelectedMediaId As Integer
 
     Public Sub BrowseToId(mediaId As Integer)
-        SelectedMediaId = mediaId
+        mSelectedMediaId = mediaId
     End Sub
 End Class
 
