@@ -44,8 +44,11 @@ Public Class MainFormTests
             Dim weekItems = form.ctlWeek.pnlView.Controls.OfType(Of UItem)().Select(Function(c) c.Item.StartTime.DayOfWeek)
             Assert.Equal({today, today, (today + 1) Mod 7}, weekItems.OrderBy(Function(d) If(d = today, 0, 1)))
 
+            Assert.Equal(Station.App.Theme.DashboardBackColour, form.ctlDashboard.BackColor)
             form.ctlDashboard.cmdEditSchedule.PerformClick()
             Assert.True(form.pnlEditor.Visible)
+            form.pnlEditor.Refresh()
+            Assert.Equal(Station.App.Theme.ListViewBackColour, form.ctlWeek.pnlView.BackColor)
             CloseMainForm(form)
         End Using
     End Sub
