@@ -25,6 +25,16 @@ Public Class MainFormTests
         Station.WaitFor(Function() form.IsDisposed, what:="for the main window to close")
     End Sub
 
+    ''' <summary>Runs body on a shown main window, then closes it, which shuts the program down.</summary>
+    Friend Shared Sub WithMainForm(body As Action(Of frmMain))
+        Dim form As frmMain = ShowMainForm()
+        Try
+            body(form)
+        Finally
+            CloseMainForm(form)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub MainWindow_ReadsTheSchedule_FillsTodaysListAndTheWeekView_AndShowsTheClash()
         Using station As New Station
@@ -35,21 +45,22 @@ Public Class MainFormTests
                                   Station.NewItem(start + 1, StartType.PinToPrevious, 2, 4, 102),
                                   Station.NewItem(((today + 1) Mod 7) * 86400, StartType.PinToPrevious, 1, 2, 103))
 
-            Dim form As frmMain = ShowMainForm()
-            Station.WaitFor(Function() form.ctlDashboard.lvwItems.Items.Count = 2, what:="for today's list")
+            WithMainForm(
+                Sub(form)
+                    Station.WaitFor(Function() form.ctlDashboard.lvwItems.Items.Count = 2, what:="for today's list")
 
-            Dim todaysTitles = form.ctlDashboard.lvwItems.Items.Cast(Of ListViewItem).Select(Function(row) row.SubItems(1).Text)
-            Assert.Equal({"First Song by First Artist", "Second Song by Second Artist"}, todaysTitles)
-            Assert.True(form.ctlDashboard.pnlClash.Visible)
-            Dim weekItems = form.ctlWeek.pnlView.Controls.OfType(Of UItem)().Select(Function(c) c.Item.StartTime.DayOfWeek)
-            Assert.Equal({today, today, (today + 1) Mod 7}, weekItems.OrderBy(Function(d) If(d = today, 0, 1)))
+                    Dim todaysTitles = form.ctlDashboard.lvwItems.Items.Cast(Of ListViewItem).Select(Function(row) row.SubItems(1).Text)
+                    Assert.Equal({"First Song by First Artist", "Second Song by Second Artist"}, todaysTitles)
+                    Assert.True(form.ctlDashboard.pnlClash.Visible)
+                    Dim weekItems = form.ctlWeek.pnlView.Controls.OfType(Of UItem)().Select(Function(c) c.Item.StartTime.DayOfWeek)
+                    Assert.Equal({today, today, (today + 1) Mod 7}, weekItems.OrderBy(Function(d) If(d = today, 0, 1)))
 
-            Assert.Equal(Station.App.Theme.DashboardBackColour, form.ctlDashboard.BackColor)
-            form.ctlDashboard.cmdEditSchedule.PerformClick()
-            Assert.True(form.pnlEditor.Visible)
-            form.pnlEditor.Refresh()
-            Assert.Equal(Station.App.Theme.ListViewBackColour, form.ctlWeek.pnlView.BackColor)
-            CloseMainForm(form)
+                    Assert.Equal(Station.App.Theme.DashboardBackColour, form.ctlDashboard.BackColor)
+                    form.ctlDashboard.cmdEditSchedule.PerformClick()
+                    Assert.True(form.pnlEditor.Visible)
+                    form.pnlEditor.Refresh()
+                    Assert.Equal(Station.App.Theme.ListViewBackColour, form.ctlWeek.pnlView.BackColor)
+                End Sub)
         End Using
     End Sub
 

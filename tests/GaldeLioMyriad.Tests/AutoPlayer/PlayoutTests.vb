@@ -35,23 +35,21 @@ Public Class PlayoutTests
             Dim start As Integer = SoonInThisHour(4, 20)
             station.WriteSchedule(Station.NewItem(start, StartType.Fixed, 1, 3, 101), Station.NewItem(start + 3, StartType.PinToPrevious, 2, 4, 102),
                                   Station.NewItem(start + 7, StartType.PinToPrevious, 3, 5, padFile:=padFile))
-            Dim form As frmMain = MainFormTests.ShowMainForm()
-            Try
-                ' The dashboard's labels are bound to these engine texts.
-                Dim engine As AutoPlayerEngine = AutoPlayerGlobal.AutoPlayerEngine
+            MainFormTests.WithMainForm(
+                Sub(form)
+                    ' The dashboard's labels are bound to these engine texts.
+                    Dim engine As AutoPlayerEngine = AutoPlayerGlobal.AutoPlayerEngine
 
-                Station.WaitFor(Function() engine.NowPlayingText = "First Song by First Artist")
-                Assert.InRange(SecondInWeek(Date.Now), start, start + 1)
-                Station.WaitFor(Function() engine.NextToPlayText = "Second Song by Second Artist")
-                Station.WaitFor(Function() engine.NowPlayingText = "Second Song by Second Artist")
-                Station.WaitFor(Function() engine.NowPlayingText = "Playlist: evening (Third Song by Third Artist)")
-                Station.WaitFor(Function() engine.NextToPlayText = "First Song by First Artist (Next Week)")
-                Station.WaitFor(Function() engine.NowPlayingText = "Playlist: evening (First Song by First Artist)")
-                Assert.True(engine.TimeRemaining > TimeSpan.FromSeconds(2))
-                Station.WaitFor(Function() AutoPlayerGlobal.ScheduleItems.All(Function(i) i.PlayedStatus = AutoPlayerItem.ItemPlayStateEnum.Played))
-            Finally
-                MainFormTests.CloseMainForm(form)
-            End Try
+                    Station.WaitFor(Function() engine.NowPlayingText = "First Song by First Artist")
+                    Assert.InRange(SecondInWeek(Date.Now), start, start + 1)
+                    Station.WaitFor(Function() engine.NextToPlayText = "Second Song by Second Artist")
+                    Station.WaitFor(Function() engine.NowPlayingText = "Second Song by Second Artist")
+                    Station.WaitFor(Function() engine.NowPlayingText = "Playlist: evening (Third Song by Third Artist)")
+                    Station.WaitFor(Function() engine.NextToPlayText = "First Song by First Artist (Next Week)")
+                    Station.WaitFor(Function() engine.NowPlayingText = "Playlist: evening (First Song by First Artist)")
+                    Assert.True(engine.TimeRemaining > TimeSpan.FromSeconds(2))
+                    Station.WaitFor(Function() AutoPlayerGlobal.ScheduleItems.All(Function(i) i.PlayedStatus = AutoPlayerItem.ItemPlayStateEnum.Played))
+                End Sub)
         End Using
     End Sub
 
@@ -60,25 +58,23 @@ Public Class PlayoutTests
         Using station As New Station(fadeSeconds:=1)
             Dim start As Integer = SoonInThisHour(3, 10)
             station.WriteSchedule(Station.NewItem(start, StartType.Fixed, 1, 4, 102), Station.NewItem(start + 2, StartType.Fixed, 2, 3, 101))
-            Dim form As frmMain = MainFormTests.ShowMainForm()
-            Try
-                Dim player As MediaPlayerLocal = AutoPlayerGlobal.MediaPlayer
-                Dim engine As AutoPlayerEngine = AutoPlayerGlobal.AutoPlayerEngine
-                Station.WaitFor(Function() engine.NowPlayingText = "Second Song by Second Artist")
+            MainFormTests.WithMainForm(
+                Sub(form)
+                    Dim player As MediaPlayerLocal = AutoPlayerGlobal.MediaPlayer
+                    Dim engine As AutoPlayerEngine = AutoPlayerGlobal.AutoPlayerEngine
+                    Station.WaitFor(Function() engine.NowPlayingText = "Second Song by Second Artist")
 
-                Dim quietest As Single = 100
-                Station.WaitFor(Function()
-                                    quietest = Math.Min(quietest, player.CurrentVolume)
-                                    Return engine.NowPlayingText = "First Song by First Artist"
-                                End Function)
-                Assert.InRange(SecondInWeek(Date.Now), start + 2, start + 3)
-                Assert.InRange(quietest, 0, 60)
-                Station.WaitFor(Function() player.CurrentVolume = 100, what:="for the volume of the next item")
-                Station.WaitFor(Function() PlayLog(station).Length = 1)
-                Assert.InRange(CInt(PlayLog(station)(0).Split(ControlChars.Tab)(6)), 1, 3)
-            Finally
-                MainFormTests.CloseMainForm(form)
-            End Try
+                    Dim quietest As Single = 100
+                    Station.WaitFor(Function()
+                                        quietest = Math.Min(quietest, player.CurrentVolume)
+                                        Return engine.NowPlayingText = "First Song by First Artist"
+                                    End Function)
+                    Assert.InRange(SecondInWeek(Date.Now), start + 2, start + 3)
+                    Assert.InRange(quietest, 0, 60)
+                    Station.WaitFor(Function() player.CurrentVolume = 100, what:="for the volume of the next item")
+                    Station.WaitFor(Function() PlayLog(station).Length = 1)
+                    Assert.InRange(CInt(PlayLog(station)(0).Split(ControlChars.Tab)(6)), 1, 3)
+                End Sub)
         End Using
     End Sub
 
@@ -87,31 +83,29 @@ Public Class PlayoutTests
         Using station As New Station
             Dim start As Integer = SoonInThisHour(3, 10)
             station.WriteSchedule(Station.NewItem(start, StartType.Fixed, 1, 4, 102))
-            Dim form As frmMain = MainFormTests.ShowMainForm()
-            Try
-            Dim dashboard As UDashboard = form.ctlDashboard
-            Dim engine As AutoPlayerEngine = AutoPlayerGlobal.AutoPlayerEngine
-            Station.WaitFor(Function() engine.State = AutoPlayerEngine.PlayerStateEnum.Playing)
-            ' Mono's bindings do not follow INotifyPropertyChanged: read the engine's CanPlay and
-            ' CanEject into the buttons, as .NET does when they change.
-            dashboard.btnPlayPause.DataBindings(0).ReadValue()
-            dashboard.btnEject.DataBindings(0).ReadValue()
+            MainFormTests.WithMainForm(
+                Sub(form)
+                    Dim dashboard As UDashboard = form.ctlDashboard
+                    Dim engine As AutoPlayerEngine = AutoPlayerGlobal.AutoPlayerEngine
+                    Station.WaitFor(Function() engine.State = AutoPlayerEngine.PlayerStateEnum.Playing)
+                    ' Mono's bindings do not follow INotifyPropertyChanged: read the engine's CanPlay and
+                    ' CanEject into the buttons, as .NET does when they change.
+                    dashboard.btnPlayPause.DataBindings(0).ReadValue()
+                    dashboard.btnEject.DataBindings(0).ReadValue()
 
-            dashboard.btnPlayPause.PerformClick()
-            Station.WaitFor(Function() engine.State = AutoPlayerEngine.PlayerStateEnum.Paused AndAlso dashboard.lvwItems.Items(0).SubItems(2).Text = "PAUSED")
-            dashboard.btnPlayPause.PerformClick()
-            Station.WaitFor(Function() engine.State = AutoPlayerEngine.PlayerStateEnum.Playing AndAlso dashboard.lvwItems.Items(0).SubItems(2).Text = "NOW PLAYING")
+                    dashboard.btnPlayPause.PerformClick()
+                    Station.WaitFor(Function() engine.State = AutoPlayerEngine.PlayerStateEnum.Paused AndAlso dashboard.lvwItems.Items(0).SubItems(2).Text = "PAUSED")
+                    dashboard.btnPlayPause.PerformClick()
+                    Station.WaitFor(Function() engine.State = AutoPlayerEngine.PlayerStateEnum.Playing AndAlso dashboard.lvwItems.Items(0).SubItems(2).Text = "NOW PLAYING")
 
-            dashboard.trackVolume.Value = 40
-            Assert.Equal(40, AutoPlayerGlobal.MediaPlayer.CurrentVolume)
-            Assert.Contains("<Volume>40</Volume>", File.ReadAllText(station.ScheduleFile))
+                    dashboard.trackVolume.Value = 40
+                    Assert.Equal(40, AutoPlayerGlobal.MediaPlayer.CurrentVolume)
+                    Assert.Contains("<Volume>40</Volume>", File.ReadAllText(station.ScheduleFile))
 
-            dashboard.btnEject.PerformClick()
-            Station.WaitFor(Function() engine.State = AutoPlayerEngine.PlayerStateEnum.Idle AndAlso AutoPlayerGlobal.MediaPlayer.State.Status = MediaPlayerState.StatusEnum.Closed)
-            Assert.Equal(AutoPlayerItem.ItemPlayStateEnum.Played, AutoPlayerGlobal.ScheduleItems.Single().PlayedStatus)
-            Finally
-                MainFormTests.CloseMainForm(form)
-            End Try
+                    dashboard.btnEject.PerformClick()
+                    Station.WaitFor(Function() engine.State = AutoPlayerEngine.PlayerStateEnum.Idle AndAlso AutoPlayerGlobal.MediaPlayer.State.Status = MediaPlayerState.StatusEnum.Closed)
+                    Assert.Equal(AutoPlayerItem.ItemPlayStateEnum.Played, AutoPlayerGlobal.ScheduleItems.Single().PlayedStatus)
+                End Sub)
         End Using
     End Sub
 
@@ -122,21 +116,19 @@ Public Class PlayoutTests
             station.WriteSchedule(Station.NewItem(start, StartType.Fixed, 1, 3, 101))
             Dim page As String = Path.Combine(station.NowPlayingFolder, "NowPlaying.htm")
             Dim picture As String = Path.Combine(station.NowPlayingFolder, "NowPlaying.jpg")
-            Dim form As frmMain = MainFormTests.ShowMainForm()
-            Try
-                Station.WaitFor(Function() File.Exists(page) AndAlso File.ReadAllText(page).Contains("First Song") AndAlso File.Exists(picture))
-                Dim html As String = File.ReadAllText(page)
-                Assert.Contains("<h1>First Song</h1>", html)
-                Assert.Contains("<h2>First Artist</h2>", html)
-                Assert.Contains("<img src=""NowPlaying.jpg""", html)
-                Station.WaitFor(Function()
-                                    Using image As Image = Image.FromFile(picture)
-                                        Return image.Width = 8
-                                    End Using
-                                End Function, what:="for the item's picture")
-            Finally
-                MainFormTests.CloseMainForm(form)
-            End Try
+            MainFormTests.WithMainForm(
+                Sub(form)
+                    Station.WaitFor(Function() File.Exists(page) AndAlso File.ReadAllText(page).Contains("First Song") AndAlso File.Exists(picture))
+                    Dim html As String = File.ReadAllText(page)
+                    Assert.Contains("<h1>First Song</h1>", html)
+                    Assert.Contains("<h2>First Artist</h2>", html)
+                    Assert.Contains("<img src=""NowPlaying.jpg""", html)
+                    Station.WaitFor(Function()
+                                        Using image As Image = Image.FromFile(picture)
+                                            Return image.Width = 8
+                                        End Using
+                                    End Function, what:="for the item's picture")
+                End Sub)
         End Using
     End Sub
 
@@ -145,16 +137,14 @@ Public Class PlayoutTests
         Using station As New Station
             Dim start As Integer = SoonInThisHour(3, 10)
             station.WriteSchedule(Station.NewItem(start, StartType.Fixed, 1, 2, 103), Station.NewItem(start + 2, StartType.PinToPrevious, 2, 3, 101))
-            Dim form As frmMain = MainFormTests.ShowMainForm()
-            Try
-            Station.WaitFor(Function() PlayLog(station).Length = 2)
-            Dim rows = PlayLog(station).Select(Function(l) l.Split(ControlChars.Tab)).ToList()
-            Dim locationId As String = AutoPlayerGlobal.MyriadSharedSettings.LocationId.ToString()
-            Assert.Equal({"103", "101"}, rows.Select(Function(r) r(3)))
-            Assert.All(rows, Sub(r) Assert.Equal({locationId, "Automation"}, {r(1), r(2)}))
-            Finally
-                MainFormTests.CloseMainForm(form)
-            End Try
+            MainFormTests.WithMainForm(
+                Sub(form)
+                    Station.WaitFor(Function() PlayLog(station).Length = 2)
+                    Dim rows = PlayLog(station).Select(Function(l) l.Split(ControlChars.Tab)).ToList()
+                    Dim locationId As String = AutoPlayerGlobal.MyriadSharedSettings.LocationId.ToString()
+                    Assert.Equal({"103", "101"}, rows.Select(Function(r) r(3)))
+                    Assert.All(rows, Sub(r) Assert.Equal({locationId, "Automation"}, {r(1), r(2)}))
+                End Sub)
         End Using
     End Sub
 

@@ -29,43 +29,44 @@ Public Class WeekViewTests
         Return form.ctlWeek.pnlView.Controls.OfType(Of UItem)().OrderBy(Function(c) c.Item.StartTime.SecondInWeek).ToList()
     End Function
 
-    Private Shared Function OpenEditor(station As Station) As frmMain
+    ''' <summary>Runs body on the week editor of a main window showing three items of day 2's 10 o'clock hour.</summary>
+    Private Shared Sub OpenEditor(station As Station, body As Action(Of frmMain))
         station.WriteSchedule(Station.NewItem(Day2 + 36000, StartType.Fixed, 1, 3, 101), Station.NewItem(Day2 + 36003, StartType.PinToPrevious, 2, 4, 102),
                               Station.NewItem(Day2 + 36007, StartType.PinToPrevious, 3, 2, 103))
-        Dim form As frmMain = MainFormTests.ShowMainForm()
-        form.ctlDashboard.cmdEditSchedule.PerformClick()
-        Station.WaitFor(Function() ItemControls(form).Count = 3)
-        Return form
-    End Function
+        MainFormTests.WithMainForm(
+            Sub(form)
+                form.ctlDashboard.cmdEditSchedule.PerformClick()
+                Station.WaitFor(Function() ItemControls(form).Count = 3)
+                body(form)
+            End Sub)
+    End Sub
 
     <Fact>
     Public Sub PlaylistDroppedOnADayColumn_IsAddedAfterThatDaysLastItem_AndSaved()
         Using station As New Station
             Dim padFile As String = Path.Combine(station.Folder, "news.cls")
             File.WriteAllLines(padFile, {"103,Third", "101,First"})
-            Dim form As frmMain = OpenEditor(station)
-            Try
-                Dim week As UListView = form.ctlWeek
-                week.Refresh()
-                Dim lines = DirectCast(GetType(UListView).GetField("mLinePositions", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(week), Integer())
-                Dim overDay2 As Point = week.PointToScreen(New Point(lines(2) - 10, 60))
-                Dim data As New DataObject(DataFormats.Text, "!PAD Path=" & padFile & " Title=News")
+            OpenEditor(station,
+                Sub(form)
+                    Dim week As UListView = form.ctlWeek
+                    week.Refresh()
+                    Dim lines = DirectCast(GetType(UListView).GetField("mLinePositions", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(week), Integer())
+                    Dim overDay2 As Point = week.PointToScreen(New Point(lines(2) - 10, 60))
+                    Dim data As New DataObject(DataFormats.Text, "!PAD Path=" & padFile & " Title=News")
 
-                Raise(week, "pnlView_DragEnter", Drag(data, overDay2))
-                Raise(week, "pnlView_DragOver", Drag(data, overDay2))
-                Raise(week, "pnlView_DragDrop", Drag(data, overDay2))
+                    Raise(week, "pnlView_DragEnter", Drag(data, overDay2))
+                    Raise(week, "pnlView_DragOver", Drag(data, overDay2))
+                    Raise(week, "pnlView_DragDrop", Drag(data, overDay2))
 
-                Dim added As AutoPlayerItem = AutoPlayerGlobal.ScheduleItems(2).Last()
-                Assert.Equal("Playlist: news", added.Title)
-                Assert.Equal({103, 101}, added.MediaItemIds.ToArray())
-                Assert.Equal(TimeSpan.FromSeconds(5), added.Duration)
-                Assert.Equal(Day2 + 36009, added.StartTime.SecondInWeek)
-                Assert.Equal(4.0, added.StartTime.IndexInHour)
-                Assert.Equal(4, ItemControls(form).Count)
-                Assert.Contains("news.cls", File.ReadAllText(station.ScheduleFile))
-            Finally
-                MainFormTests.CloseMainForm(form)
-            End Try
+                    Dim added As AutoPlayerItem = AutoPlayerGlobal.ScheduleItems(2).Last()
+                    Assert.Equal("Playlist: news", added.Title)
+                    Assert.Equal({103, 101}, added.MediaItemIds.ToArray())
+                    Assert.Equal(TimeSpan.FromSeconds(5), added.Duration)
+                    Assert.Equal(Day2 + 36009, added.StartTime.SecondInWeek)
+                    Assert.Equal(4.0, added.StartTime.IndexInHour)
+                    Assert.Equal(4, ItemControls(form).Count)
+                    Assert.Contains("news.cls", File.ReadAllText(station.ScheduleFile))
+                End Sub)
         End Using
     End Sub
 
@@ -74,45 +75,36 @@ Public Class WeekViewTests
         Using station As New Station
             Dim padFile As String = Path.Combine(station.Folder, "jingles.cls")
             File.WriteAllLines(padFile, {"103,Third"})
-            Dim form As frmMain = OpenEditor(station)
-            Try
-                Dim move As New DataObject(GetType(UItem).FullName, ItemControls(form)(2))
-                Raise(ItemControls(form)(1), "OnDragDrop", Drag(move, Point.Empty))
-                Station.WaitFor(Function() AutoPlayerGlobal.ScheduleItems(2)(1).Title = "Third Song", what:="for the move")
-                Assert.Equal({Day2 + 36000, Day2 + 36003, Day2 + 36005}, AutoPlayerGlobal.ScheduleItems.Select(Function(i) i.StartTime.SecondInWeek))
+            OpenEditor(station,
+                Sub(form)
+                    Dim move As New DataObject(GetType(UItem).FullName, ItemControls(form)(2))
+                    Raise(ItemControls(form)(1), "OnDragDrop", Drag(move, Point.Empty))
+                    Station.WaitFor(Function() AutoPlayerGlobal.ScheduleItems(2)(1).Title = "Third Song", what:="for the move")
+                    Assert.Equal({Day2 + 36000, Day2 + 36003, Day2 + 36005}, AutoPlayerGlobal.ScheduleItems.Select(Function(i) i.StartTime.SecondInWeek))
 
-                Dim insert As New DataObject(DataFormats.Text, "!PAD Path=" & padFile)
-                Raise(ItemControls(form)(2), "OnDragDrop", Drag(insert, Point.Empty))
-                Station.WaitFor(Function() AutoPlayerGlobal.ScheduleItems.Count() = 4, what:="for the insert")
-                Assert.Equal({"First Song", "Third Song", "Playlist: jingles", "Second Song"}, AutoPlayerGlobal.ScheduleItems.Select(Function(i) i.Title))
-                Assert.Equal({Day2 + 36000, Day2 + 36003, Day2 + 36005, Day2 + 36007}, AutoPlayerGlobal.ScheduleItems.Select(Function(i) i.StartTime.SecondInWeek))
-                Assert.Contains("jingles.cls", File.ReadAllText(station.ScheduleFile))
-            Finally
-                MainFormTests.CloseMainForm(form)
-            End Try
+                    Dim insert As New DataObject(DataFormats.Text, "!PAD Path=" & padFile)
+                    Raise(ItemControls(form)(2), "OnDragDrop", Drag(insert, Point.Empty))
+                    Station.WaitFor(Function() AutoPlayerGlobal.ScheduleItems.Count() = 4, what:="for the insert")
+                    Assert.Equal({"First Song", "Third Song", "Playlist: jingles", "Second Song"}, AutoPlayerGlobal.ScheduleItems.Select(Function(i) i.Title))
+                    Assert.Equal({Day2 + 36000, Day2 + 36003, Day2 + 36005, Day2 + 36007}, AutoPlayerGlobal.ScheduleItems.Select(Function(i) i.StartTime.SecondInWeek))
+                    Assert.Contains("jingles.cls", File.ReadAllText(station.ScheduleFile))
+                End Sub)
         End Using
     End Sub
 
     <Fact>
     Public Sub DeletingAnItem_ClosesTheGap_AndSavesTheSchedule()
         Using station As New Station
-            station.WriteSchedule(Station.NewItem(Day2 + 36000, StartType.Fixed, 1, 3, 101), Station.NewItem(Day2 + 36003, StartType.PinToPrevious, 2, 4, 102),
-                                  Station.NewItem(Day2 + 36007, StartType.PinToPrevious, 3, 2, 103))
-            Dim form As frmMain = MainFormTests.ShowMainForm()
-            Try
-                form.ctlDashboard.cmdEditSchedule.PerformClick()
-                Station.WaitFor(Function() ItemControls(form).Count = 3)
+            OpenEditor(station,
+                Sub(form)
+                    form.ctlWeek.DeleteItem(ItemControls(form)(0))
 
-                form.ctlWeek.DeleteItem(ItemControls(form)(0))
-
-                Assert.Equal({Day2 + 36000, Day2 + 36004}, AutoPlayerGlobal.ScheduleItems.Select(Function(i) i.StartTime.SecondInWeek))
-                Assert.Equal(2, ItemControls(form).Count)
-                Dim saved As String = File.ReadAllText(station.ScheduleFile)
-                Assert.DoesNotContain("<HDRef>101</HDRef>", saved)
-                Assert.Contains("<SecondInHour>4</SecondInHour>", saved)
-            Finally
-                MainFormTests.CloseMainForm(form)
-            End Try
+                    Assert.Equal({Day2 + 36000, Day2 + 36004}, AutoPlayerGlobal.ScheduleItems.Select(Function(i) i.StartTime.SecondInWeek))
+                    Assert.Equal(2, ItemControls(form).Count)
+                    Dim saved As String = File.ReadAllText(station.ScheduleFile)
+                    Assert.DoesNotContain("<HDRef>101</HDRef>", saved)
+                    Assert.Contains("<SecondInHour>4</SecondInHour>", saved)
+                End Sub)
         End Using
     End Sub
 
