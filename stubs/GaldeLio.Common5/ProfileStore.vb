@@ -10,8 +10,14 @@ Public Module ProfileStore
         End Get
     End Property
 
+    Public ReadOnly Property ProfilesFolder As String
+        Get
+            Return Path.Combine(RootFolder, "Profiles")
+        End Get
+    End Property
+
     Public Function ProfileFolder(profileName As String) As String
-        Return Path.Combine(RootFolder, "Profiles", profileName)
+        Return Path.Combine(ProfilesFolder, profileName)
     End Function
 
     Public Function ReadSettings(fileName As String) As Dictionary(Of String, String)

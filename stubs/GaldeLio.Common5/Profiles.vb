@@ -36,9 +36,8 @@ Public Class Profiles
     End Property
 
     Public Shared Function ReadAllProfiles(locations As ProfileDescription.LocationTypeFlags) As List(Of ProfileDescription)
-        Dim folder As String = Path.GetDirectoryName(ProfileStore.ProfileFolder("x"))
-        If Not Directory.Exists(folder) Then Return New List(Of ProfileDescription)
-        Return Directory.GetDirectories(folder).OrderBy(Function(f) f).Select(Function(f) New ProfileDescription With {.ProfileName = Path.GetFileName(f)}).ToList()
+        If Not Directory.Exists(ProfileStore.ProfilesFolder) Then Return New List(Of ProfileDescription)
+        Return Directory.GetDirectories(ProfileStore.ProfilesFolder).OrderBy(Function(f) f).Select(Function(f) New ProfileDescription With {.ProfileName = Path.GetFileName(f)}).ToList()
     End Function
 
 End Class
