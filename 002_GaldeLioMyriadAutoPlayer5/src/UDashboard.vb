@@ -141,6 +141,17 @@ Public Class UDashboard
             Me.BackColor = mTheme.DashboardBackColour
         End With
     End Sub
+    ''' <summary>
+    ''' The bindings to the changed engine property read it again: Mono's bindings do not follow
+    ''' INotifyPropertyChanged. The engine raises PropertyChanged on the UI thread.
+    ''' </summary>
+    Private Sub mEngine_PropertyChanged(sender As Object, e As System.ComponentModel.PropertyChangedEventArgs) Handles mEngine.PropertyChanged
+        For Each bound As Control In {lblNowPlaying, lblNext, picMediaItemImage, btnPlayPause, btnEject}
+            For Each binding As Binding In bound.DataBindings
+                If binding.BindingMemberInfo.BindingField = e.PropertyName Then binding.ReadValue()
+            Next
+        Next
+    End Sub
     'item ended
     Private Sub mEngine_ItemEnded(sender As Object, e As AutoPlayerEngine.PlayListItemEventArgs) Handles mEngine.ItemEnded
         ' Invoke on a disposed control throws, so a late event after closing is dropped.

@@ -134,6 +134,8 @@ Public Class UListView
         If bChanged Then
             ' --- Also check for collisions
             ScheduleItems.CheckForCollisions()
+            PositionControls()
+            Me.Refresh()
         End If
     End Sub
 

@@ -37,16 +37,21 @@ Public Class PlayoutTests
                                   Station.NewItem(start + 7, StartType.PinToPrevious, 3, 5, padFile:=padFile))
             MainFormTests.WithMainForm(
                 Sub(form)
-                    ' The dashboard's labels are bound to these engine texts.
+                    Dim dashboard As UDashboard = form.ctlDashboard
                     Dim engine As AutoPlayerEngine = AutoPlayerGlobal.AutoPlayerEngine
 
-                    Station.WaitFor(Function() engine.NowPlayingText = "First Song by First Artist")
+                    Station.WaitFor(Function() dashboard.lblNowPlaying.Text = "First Song by First Artist")
                     Assert.InRange(SecondInWeek(Date.Now), start, start + 1)
-                    Station.WaitFor(Function() engine.NextToPlayText = "Second Song by Second Artist")
-                    Station.WaitFor(Function() engine.NowPlayingText = "Second Song by Second Artist")
-                    Station.WaitFor(Function() engine.NowPlayingText = "Playlist: evening (Third Song by Third Artist)")
-                    Station.WaitFor(Function() engine.NextToPlayText = "First Song by First Artist (Next Week)")
-                    Station.WaitFor(Function() engine.NowPlayingText = "Playlist: evening (First Song by First Artist)")
+                    Station.WaitFor(Function() dashboard.lblNext.Text = "Second Song by Second Artist")
+                    Station.WaitFor(Function() dashboard.lblNowPlaying.Text = "Second Song by Second Artist")
+                    ' The pictures before are disposed: the dashboard shows the second item's, also after the week editor.
+                    Station.WaitFor(Function() dashboard.picMediaItemImage.BackgroundImage Is engine.CurrentImage AndAlso engine.CurrentImage.Width <> 8)
+                    dashboard.cmdEditSchedule.PerformClick()
+                    form.cmdDashboard.PerformClick()
+                    dashboard.Refresh()
+                    Station.WaitFor(Function() dashboard.lblNowPlaying.Text = "Playlist: evening (Third Song by Third Artist)")
+                    Station.WaitFor(Function() dashboard.lblNext.Text = "First Song by First Artist (Next Week)")
+                    Station.WaitFor(Function() dashboard.lblNowPlaying.Text = "Playlist: evening (First Song by First Artist)")
                     Assert.True(engine.TimeRemaining > TimeSpan.FromSeconds(2))
                     Station.WaitFor(Function() AutoPlayerGlobal.ScheduleItems.All(Function(i) i.PlayedStatus = AutoPlayerItem.ItemPlayStateEnum.Played))
                 End Sub)
@@ -87,11 +92,7 @@ Public Class PlayoutTests
                 Sub(form)
                     Dim dashboard As UDashboard = form.ctlDashboard
                     Dim engine As AutoPlayerEngine = AutoPlayerGlobal.AutoPlayerEngine
-                    Station.WaitFor(Function() engine.State = AutoPlayerEngine.PlayerStateEnum.Playing)
-                    ' Mono's bindings do not follow INotifyPropertyChanged: read the engine's CanPlay and
-                    ' CanEject into the buttons, as .NET does when they change.
-                    dashboard.btnPlayPause.DataBindings(0).ReadValue()
-                    dashboard.btnEject.DataBindings(0).ReadValue()
+                    Station.WaitFor(Function() engine.State = AutoPlayerEngine.PlayerStateEnum.Playing AndAlso dashboard.btnPlayPause.Enabled AndAlso dashboard.btnEject.Enabled)
 
                     dashboard.btnPlayPause.PerformClick()
                     Station.WaitFor(Function() engine.State = AutoPlayerEngine.PlayerStateEnum.Paused AndAlso dashboard.lvwItems.Items(0).SubItems(2).Text = "PAUSED")

@@ -93,14 +93,20 @@ Public Class WeekViewTests
     End Sub
 
     <Fact>
-    Public Sub DeletingAnItem_ClosesTheGap_AndSavesTheSchedule()
+    Public Sub DeletingTheSelectedItemWithTheDeleteKey_ClosesTheGapInTheScheduleAndTheDayColumn_AndSavesTheSchedule()
         Using station As New Station
             OpenEditor(station,
                 Sub(form)
-                    form.ctlWeek.DeleteItem(ItemControls(form)(0))
+                    ItemControls(form)(0).Item.IsSelected = True
+                    ' Answers Yes on the confirmation box once it shows.
+                    Using answer As New Timer With {.Interval = 50}
+                        AddHandler answer.Tick, Sub() Application.OpenForms.Cast(Of Form)().Where(Function(f) f IsNot form).SelectMany(Function(f) f.Controls.OfType(Of Button)()).FirstOrDefault(Function(b) b.Text.Replace("&", "") = "Yes")?.PerformClick()
+                        answer.Start()
+                        Raise(form, "OnKeyDown", New KeyEventArgs(Keys.Delete))
+                    End Using
 
                     Assert.Equal({Day2 + 36000, Day2 + 36004}, AutoPlayerGlobal.ScheduleItems.Select(Function(i) i.StartTime.SecondInWeek))
-                    Assert.Equal(2, ItemControls(form).Count)
+                    Assert.Equal({2, 94}, ItemControls(form).Select(Function(c) c.Top))
                     Dim saved As String = File.ReadAllText(station.ScheduleFile)
                     Assert.DoesNotContain("<HDRef>101</HDRef>", saved)
                     Assert.Contains("<SecondInHour>4</SecondInHour>", saved)
