@@ -446,6 +446,8 @@ Public Class UListView
                     If ctlItem.Item.mGUID = item.mGUID Then
                         ' --- move it to the new position
                         ctlItem.Top = iTopPos
+                        ' --- and repaint it, as its start time may have changed
+                        ctlItem.Invalidate()
 
                         ' --- calculate the next top position
                         iTopPos += 90 + 2 ' --- including a 2 pixel gap between items .. the height is hardcoded to 90 at the moment

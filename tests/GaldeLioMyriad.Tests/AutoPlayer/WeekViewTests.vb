@@ -98,6 +98,12 @@ Public Class WeekViewTests
             OpenEditor(station,
                 Sub(form)
                     ItemControls(form)(0).Item.IsSelected = True
+                    ' Where each control that moves up was last painted: the box's own repaints come before the move.
+                    Dim paintedAtTop As New Dictionary(Of UItem, Integer)
+                    For Each moved As UItem In ItemControls(form).Skip(1)
+                        paintedAtTop(moved) = -1
+                        AddHandler moved.Paint, Sub() paintedAtTop(moved) = moved.Top
+                    Next
                     ' Answers Yes on the confirmation box once it shows.
                     Using answer As New Timer With {.Interval = 50}
                         AddHandler answer.Tick, Sub() Application.OpenForms.Cast(Of Form)().Where(Function(f) f IsNot form).SelectMany(Function(f) f.Controls.OfType(Of Button)()).FirstOrDefault(Function(b) b.Text.Replace("&", "") = "Yes")?.PerformClick()
@@ -107,6 +113,8 @@ Public Class WeekViewTests
 
                     Assert.Equal({Day2 + 36000, Day2 + 36004}, AutoPlayerGlobal.ScheduleItems.Select(Function(i) i.StartTime.SecondInWeek))
                     Assert.Equal({2, 94}, ItemControls(form).Select(Function(c) c.Top))
+                    ' Each draws its new start time again once the message loop has run.
+                    Station.WaitFor(Function() paintedAtTop.All(Function(p) p.Value = p.Key.Top), seconds:=2, what:="for the moved items to repaint")
                     Dim saved As String = File.ReadAllText(station.ScheduleFile)
                     Assert.DoesNotContain("<HDRef>101</HDRef>", saved)
                     Assert.Contains("<SecondInHour>4</SecondInHour>", saved)
