@@ -479,7 +479,7 @@ Public Class AutoPlayerEngine
 
                 Try
                     mPlayTimer.Stop()
-                    mPlayer.PlayPauseAsync(MediaPlayerState.PlayerEventArgs.ActionSourceEnum.Unknown)
+                    mPlayer.PauseAsync(MediaPlayerState.PlayerEventArgs.ActionSourceEnum.Unknown)
                     ' This waits up to one second for a tick already in progress before
                     ' closing the event.
                     mTimerEvent.WaitOne(1000)

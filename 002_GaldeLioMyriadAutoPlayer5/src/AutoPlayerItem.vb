@@ -41,8 +41,7 @@ Public Class AutoPlayerItem
     Protected mTimeClash As Boolean
 
     ''' <summary>
-    ''' Title and Artist start as empty strings because Clone reads their Length and needs them to
-    ''' be non-Nothing.
+    ''' Title and Artist start as empty strings.
     ''' </summary>
     Sub New()
         mGUID = Guid.NewGuid()
@@ -67,15 +66,14 @@ Public Class AutoPlayerItem
             .mGUID = mGUID
             ' This copies the raw field, so any line breaks that the Title getter removes are kept
             ' in the copy.
-            Array.Resize(tempChars, mTitle.Length)
-            mTitle.CopyTo(0, tempChars, 0, mTitle.Length)
-            ' The characters pass through Encoding.Default, the system ANSI code page, on the way
-            ' into the copy.
-            .mTitle = System.Text.Encoding.Default.GetString(System.Text.Encoding.Default.GetBytes(tempChars))
+            ' Len gives 0 for a Nothing field, which is copied as "".
+            Array.Resize(tempChars, Len(mTitle))
+            mTitle?.CopyTo(0, tempChars, 0, Len(mTitle))
+            .mTitle = New String(tempChars)
 
-            Array.Resize(tempChars, mArtist.Length)
-            mArtist.CopyTo(0, tempChars, 0, mArtist.Length)
-            .mArtist = System.Text.Encoding.Default.GetString(System.Text.Encoding.Default.GetBytes(tempChars))
+            Array.Resize(tempChars, Len(mArtist))
+            mArtist?.CopyTo(0, tempChars, 0, Len(mArtist))
+            .mArtist = New String(tempChars)
 
             .mStartTime = mStartTime.Clone
             .mPlayState = mPlayState

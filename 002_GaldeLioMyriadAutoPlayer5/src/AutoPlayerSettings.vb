@@ -196,7 +196,8 @@ Public Class AutoPlayerSettings
         Dim bValidated As Boolean
         For Each nodScheduleItem As XmlNode In nodScheduleItems
             ' A missing element is not an error. Only an element that is present with a bad value
-            ' rejects the item, apart from Type, which is required.
+            ' rejects the item, apart from Type, which is required, and the HDRef or Filename that
+            ' the type needs.
             bValidated = True
             Dim siItem As New AutoPlayerItem
             Dim nodItemProperty = nodScheduleItem.SelectSingleNode("HDRef")
@@ -266,6 +267,8 @@ Public Class AutoPlayerSettings
                 Dim n = Val(nodItemProperty.InnerText)
                 If n = AutoPlayerItem.ItemTypeEnum.MediaItem Then
                     siItem.Type = AutoPlayerItem.ItemTypeEnum.MediaItem
+                    ' Without an HDRef the item has no media to play, show or save.
+                    If siItem.MediaItemIds.Count = 0 Then bValidated = False
                     For Each i As Integer In siItem.MediaItemIds
                         ' A missing record rejects the item. A record without a length is kept
                         ' with a 15-minute placeholder duration.

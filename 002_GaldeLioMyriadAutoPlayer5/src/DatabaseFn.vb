@@ -465,10 +465,10 @@ Module DatabaseFn
         End Try
     End Function
 
-    Public Function ReadNumericSettingFromDatabase(connection As SqlConnection, itemName As String, defaultValue As Double, Optional ByVal useLegacySettings As Boolean = False) As String
+    Public Function ReadNumericSettingFromDatabase(connection As SqlConnection, itemName As String, defaultValue As Double, Optional ByVal useLegacySettings As Boolean = False) As Double
         'Early exit
-        If connection Is Nothing Then Return ""
-        If itemName = "" Then Return ""
+        If connection Is Nothing Then Return defaultValue
+        If itemName = "" Then Return defaultValue
 
         Try
             'create the command
@@ -484,7 +484,8 @@ Module DatabaseFn
                 Return Double.Parse(readResult, System.Globalization.CultureInfo.InvariantCulture)
             End Using
         Catch ex As Exception
-            Return ""
+            ' A NULL Value (CStr throws on DBNull), text that is not a number or a database error.
+            Return defaultValue
         End Try
     End Function
 

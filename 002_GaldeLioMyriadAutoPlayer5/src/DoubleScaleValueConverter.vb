@@ -29,7 +29,7 @@ Public Class DoubleScaleValueConverter
                 '   Take minimum of ratio and fixed limit
                 Dim s As String() = sValue.Split(","c)
                 Dim sd As Double = Double.Parse(s(0), System.Globalization.CultureInfo.InvariantCulture)
-                Return Math.Max(Double.Parse(s(1), System.Globalization.CultureInfo.InvariantCulture), db * sd)
+                Return Math.Min(Double.Parse(s(1), System.Globalization.CultureInfo.InvariantCulture), db * sd)
             End If
 
             Dim sf As Double = Double.Parse(sValue, System.Globalization.CultureInfo.InvariantCulture)

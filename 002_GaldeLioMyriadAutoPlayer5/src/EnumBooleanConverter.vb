@@ -30,7 +30,8 @@ Public Class InvEnumToBooleanConverter
     End Function
 
     Public Overrides Function ConvertBack(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As CultureInfo) As Object
-        Return Not MyBase.ConvertBack(value, targetType, parameter, culture)
+        ' The input is inverted, not the result: False writes the parameter back, True does nothing.
+        Return MyBase.ConvertBack(Not CBool(value), targetType, parameter, culture)
     End Function
 
 End Class

@@ -31,15 +31,15 @@ Public Class EnumerationExtension
                 Return
             End If
 
-            ' A Nullable enum passes the check because its underlying type is tested, but the type
-            ' is stored as given.
+            ' A Nullable enum passes the check because its underlying type is tested, and the
+            ' underlying enum type is stored.
             Dim underlyingType As Type = If((Nullable.GetUnderlyingType(value)), value)
 
             If underlyingType.IsEnum = False Then
                 Throw New ArgumentException("Type must be an Enum.")
             End If
 
-            Me._enumType = value
+            Me._enumType = underlyingType
         End Set
     End Property
 

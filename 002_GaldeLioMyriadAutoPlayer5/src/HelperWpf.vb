@@ -225,8 +225,9 @@ Friend Module HelperWpf
 
 			Dim rect As New Rect(x, y, w, h)
 
-			If rect.Equals(Rect.Empty) Then
-				rect = .Owner?.Clip?.Bounds
+			' A zero-size rect falls back to the owner's, and without one the window is left alone.
+			If rect.Width = 0 AndAlso rect.Height = 0 Then
+				rect = If(.Owner?.Clip?.Bounds, Rect.Empty)
 			End If
 
 			If rect.Equals(Rect.Empty) Then
@@ -410,9 +411,9 @@ Friend Module HelperWpf
 				Return MessageBox.Show(messageBoxText, caption, button, icon)
 			End If
 			If Application.Current.Dispatcher.CheckAccess() Then
-				Return MessageBox.Show(New Window With {.Topmost = True}, messageBoxText, caption, button, icon)
+				Return ShowOwned(Function(owner) MessageBox.Show(owner, messageBoxText, caption, button, icon))
 			Else
-				Return Application.Current.Dispatcher.Invoke(Function() MessageBox.Show(New Window With {.Topmost = True}, messageBoxText, caption, button, icon))
+				Return Application.Current.Dispatcher.Invoke(Function() ShowOwned(Function(owner) MessageBox.Show(owner, messageBoxText, caption, button, icon)))
 			End If
 		End Function
 
@@ -423,10 +424,25 @@ Friend Module HelperWpf
 			 ByVal icon As MessageBoxImage,
 			 ByVal defaultResult As MessageBoxResult) As MessageBoxResult
 			If Application.Current Is Nothing OrElse Application.Current.Dispatcher.CheckAccess() Then
-				Return MessageBox.Show(New Window With {.Topmost = True}, messageBoxText, caption, button, icon, defaultResult)
+				Return ShowOwned(Function(owner) MessageBox.Show(owner, messageBoxText, caption, button, icon, defaultResult))
 			Else
-				Return Application.Current.Dispatcher.Invoke(Function() MessageBox.Show(New Window With {.Topmost = True}, messageBoxText, caption, button, icon, defaultResult))
+				Return Application.Current.Dispatcher.Invoke(Function() ShowOwned(Function(owner) MessageBox.Show(owner, messageBoxText, caption, button, icon, defaultResult)))
 			End If
+		End Function
+
+		''' <summary>
+		''' The box's owner is a hidden top-most window. It gets its handle first, as an owner without one
+		''' leaves the box unowned and not on top, and is closed afterwards, which takes it out of the
+		''' application's windows.
+		''' </summary>
+		Private Shared Function ShowOwned(show As Func(Of Window, MessageBoxResult)) As MessageBoxResult
+			Dim owner As New Window With {.Topmost = True}
+			Call New WindowInteropHelper(owner).EnsureHandle()
+			Try
+				Return show(owner)
+			Finally
+				owner.Close()
+			End Try
 		End Function
 	End Class
 

@@ -36,6 +36,8 @@ Public Class MultiOREnumToVisibilityConverter
         Dim e As [Enum] = [Enum].Parse(values(0).[GetType](), values(0).ToString())
 
         For i = 1 To values.Count - 1
+            ' A later value still unset or null while the bindings initialise, as the first above.
+            If values(i) Is DependencyProperty.UnsetValue OrElse values(i) Is Nothing Then Return DependencyProperty.UnsetValue
             If [Enum].Parse(e.GetType(), values(i).ToString()).Equals(e) Then
                 Return _Visibility
             End If

@@ -51,14 +51,14 @@ Public Class UIDrag
         mExistingItem = item
     End Sub
     ''' <summary>
-    ''' The getter returns the item from SetScheduleItem, and the setter writes a separate field.
+    ''' The same item as SetScheduleItem sets.
     ''' </summary>
     Public Property ScheduleItem As AutoPlayerItem
         Get
             Return mExistingItem
         End Get
         Set(value As AutoPlayerItem)
-            _scheduleItem = value
+            mExistingItem = value
         End Set
     End Property
 

@@ -320,8 +320,9 @@ Public Class UListView
                             Next
 
                             Dim fInfo As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(sPathPls)
-                            ' Example: "Morning.pls" gives the title "Playlist: Morning".
-                            .Title = "Playlist: " & fInfo.Name.Replace(fInfo.Extension, "")
+                            ' Example: "Morning.pls" gives the title "Playlist: Morning"; a name without
+                            ' an extension stays whole.
+                            .Title = "Playlist: " & Replace(fInfo.Name, fInfo.Extension, "")
                             .PadFilename = sPathPls
                             .Duration = durTotalTime
                             .UIMoving = True

@@ -16,10 +16,10 @@ Public Class UriToCachedBitmapImageConverter
             Return DependencyProperty.UnsetValue
         ElseIf Not String.IsNullOrEmpty(value.ToString()) Then
             Dim sValid As String = value.ToString()
-            ' Local paths, whether file:, drive-letter or UNC, are checked with File.Exists, so a
-            ' missing file gives UnsetValue instead of a failed load.
-            If sValid.StartsWith("file:", StringComparison.InvariantCultureIgnoreCase) OrElse sValid(1) = ":" OrElse sValid.StartsWith("\\") Then
-                If Not File.Exists(sValid) Then
+            ' Local paths, whether file:, drive-letter or UNC, are checked with File.Exists (a file:
+            ' URI as its local path), so a missing file gives UnsetValue instead of a failed load.
+            If sValid.StartsWith("file:", StringComparison.InvariantCultureIgnoreCase) OrElse Mid(sValid, 2, 1) = ":" OrElse sValid.StartsWith("\\") Then
+                If Not File.Exists(If(sValid.StartsWith("file:", StringComparison.InvariantCultureIgnoreCase), New Uri(sValid).LocalPath, sValid)) Then
                     Return DependencyProperty.UnsetValue
                 End If
             ElseIf Not sValid.StartsWith("http:", StringComparison.InvariantCultureIgnoreCase) AndAlso Not sValid.StartsWith("https:", StringComparison.InvariantCultureIgnoreCase) Then

@@ -14,13 +14,15 @@ Public Class UtcToNiceLocalDateTimeConverter
             Return Nothing
         End If
 
+        Dim bShort As Boolean = False
         If parameter IsNot Nothing Then
-            parameter.ToString().Equals("short", StringComparison.InvariantCultureIgnoreCase)
+            bShort = parameter.ToString().Equals("short", StringComparison.InvariantCultureIgnoreCase)
         End If
 
         Try
             Dim dtLocal As DateTime = DirectCast(value, DateTime).ToLocalTime()
-            Dim sPattern As String = CultureInfo.CurrentCulture.DateTimeFormat.LongDatePattern
+            ' "short" takes the culture's short date pattern instead of the long one.
+            Dim sPattern As String = If(bShort, CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern, CultureInfo.CurrentCulture.DateTimeFormat.LongDatePattern)
             ' Abbreviates the month, e.g. "dddd, MMMM d, yyyy" becomes "dddd, MMM d, yyyy".
             ' Formatting uses the current culture, not the culture argument.
             sPattern = sPattern.Replace("MMMM", "MMM")

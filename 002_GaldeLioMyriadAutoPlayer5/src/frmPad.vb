@@ -104,6 +104,9 @@ Public Class frmPad
                                 ' cancel closing if the save failed
                                 e.Cancel = True
                             End If
+                        Else
+                            ' cancel closing if no file was chosen, so the edits are kept
+                            e.Cancel = True
                         End If
                     End Using
                 Case MsgBoxResult.No

@@ -67,10 +67,11 @@ Module modAutoPlayer5
                                 title = "(Untitled Item)"
                             End If
                             artist = If(dbItem.ArtistNames, "")
-                            sb.AppendLine(String.Format("Media Item {0}: ""{1}""", item.MediaItemIds(i), title))
+                            sb.Append(String.Format("Media Item {0}: ""{1}""", item.MediaItemIds(i), title))
                             If artist.Trim().Length <> 0 Then
-                                .Append(" by " & artist).AppendLine()
+                                .Append(" by " & artist)
                             End If
+                            .AppendLine()
                         End If
                     Next
                     .AppendLine("Start time: " & item.StartTime.ToString(""))

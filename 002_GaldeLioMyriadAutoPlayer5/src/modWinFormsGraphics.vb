@@ -31,7 +31,7 @@ Module modWinFormsGraphics
             'Someone isn't respecting access levels
         End Try
     End Sub
-    Private Const TVM_SETEXTENDEDSTYLE As Integer = &H110C
+    Private Const TVM_SETEXTENDEDSTYLE As Integer = &H112C
     Private Const TVS_EX_DOUBLEBUFFER As Integer = &H4
 
     Private Class NativeMethods

@@ -174,10 +174,6 @@ Public Class MediaPlayerLocal
         Return Task.FromResult(True)
     End Function
 
-    Public Function PlayPauseAsync(source As MediaPlayerState.PlayerEventArgs.ActionSourceEnum) As Task(Of Boolean)
-        Return If(State.Status = MediaPlayerState.StatusEnum.Playing, PauseAsync(source), PlayAsync(source))
-    End Function
-
     Public Function CloseAsync(source As MediaPlayerState.PlayerEventArgs.ActionSourceEnum) As Task(Of Boolean)
         Return Task.FromResult(Close())
     End Function

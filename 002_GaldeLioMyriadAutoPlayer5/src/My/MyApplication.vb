@@ -226,7 +226,7 @@ Partial Friend Class MyApplication
     End Property
 
 
-    Private Async Sub MyApplication_Startup(sender As Object, e As ApplicationServices.StartupEventArgs) Handles Me.Startup
+    Private Sub MyApplication_Startup(sender As Object, e As ApplicationServices.StartupEventArgs) Handles Me.Startup
 
         ' Set before any Xceed control is created.
         Xceed.Wpf.Toolkit.Licenser.LicenseKey = "XCEED_LICENSE_KEY_PLACEHOLDER"
@@ -493,9 +493,10 @@ Partial Friend Class MyApplication
 
                 loadResult = AutoPlayerGlobal.MyriadSharedSettings.LoadProfile(profileName, True, reportingLevel)
 
-                ' After the user has edited the profile, only these two results count as success.
+                ' After the user has edited the profile, only these three results count as success.
                 ' Any other result cancels startup.
-                If loadResult <> SharedSettings.LoadSettingsResultEnum.SuccessAfterLoadProfileImportedSuccessfully AndAlso
+                If loadResult <> SharedSettings.LoadSettingsResultEnum.Success AndAlso
+                   loadResult <> SharedSettings.LoadSettingsResultEnum.SuccessAfterLoadProfileImportedSuccessfully AndAlso
                    loadResult <> SharedSettings.LoadSettingsResultEnum.SuccessAfterLoadProfileCreatedNewDefaultProfile Then
 
                     DebugText = "failed to SharedSettings.LoadProfile after user edit"
@@ -518,7 +519,10 @@ Partial Friend Class MyApplication
 
         Me.MainSplash.SetCurrentAction("Loading Media Engine...")
         Dim MediaEngineCreatePlayer As MediaEngine.PlayerTypeEnum = MediaEngine.PlayerTypeEnum.MultiChannel_ActiveX
-        Dim mediaEngineStartResult As Boolean = Await LoadMediaEngineAsync(profileName, MediaEngineCreatePlayer)
+        ' Startup waits here, as for the licence check: returning at an Await would let the main form
+        ' start and ignore e.Cancel. The load runs on a pool thread, so that its own awaits do not
+        ' wait for this blocked thread.
+        Dim mediaEngineStartResult As Boolean = Task.Run(Function() LoadMediaEngineAsync(profileName, MediaEngineCreatePlayer)).GetAwaiter().GetResult()
         If mediaEngineStartResult = False Then
             DebugText = "failed to load media engine"
             BRDebug.ExitMethod(DebugText)
@@ -576,8 +580,7 @@ Partial Friend Class MyApplication
                 ' However, now you need to use Myriad Playout to create the first Database
                 ' This is because AutoPlayer can also be run on an Offline Computer
 
-                MessageBox.Show(
-                    New Window() With {.Topmost = True},
+                TopMostMessageBox.Show(
                     $"No Myriad Databases could be found, you will need to create one using Myriad Playout and add some Media Items before you can use {My.Application.Info.Title}.",
                     "Open Database",
                     MessageBoxButton.OK,
@@ -629,7 +632,8 @@ Partial Friend Class MyApplication
 
             Me.MainSplash.SetCurrentAction($"Opening database '{mDatabaseName}'...")
 
-            Dim result As Boolean = Await .OpenDatabaseAsync(mDatabaseName, AutoPlayerGlobal.MyriadSharedSettings.FileLocations.SqlConnectionSettings.ConnectionString, True, False)
+            ' Waited for as the media engine above.
+            Dim result As Boolean = Task.Run(Function() .OpenDatabaseAsync(mDatabaseName, AutoPlayerGlobal.MyriadSharedSettings.FileLocations.SqlConnectionSettings.ConnectionString, True, False)).GetAwaiter().GetResult()
 
             If result = False Then
                 DebugText = "Failed to Open the Myriad Database"
@@ -801,8 +805,12 @@ Partial Friend Class MyApplication
         BRDebug.ExitMethod()
     End Function
 
-    Private Async Sub MyApplication_Shutdown(sender As Object, e As EventArgs) Handles Me.Shutdown
-        Await ShutdownAsync()
+    ''' <summary>
+    ''' Waits for the sequence, as the program ends when this returns. The message loop has ended, so
+    ''' it runs on a pool thread, where its awaits need no loop to go on.
+    ''' </summary>
+    Private Sub MyApplication_Shutdown(sender As Object, e As EventArgs) Handles Me.Shutdown
+        Task.Run(Function() ShutdownAsync()).GetAwaiter().GetResult()
     End Sub
 
     ''' <summary>

@@ -67,6 +67,7 @@ Public Class ScheduleTests
                 item(1, Good.Replace("<Index>1</Index>", "<Index>0</Index>")) &
                 item(1, Good.Replace("<StartType>2</StartType>", "<StartType>3</StartType>")) &
                 item(1, Good.Replace("<HDRef>101</HDRef>", "<HDRef>999</HDRef>")) &
+                item(1, Good.Replace("<HDRef>101</HDRef>", "")) &
                 item(2, "<Filename>" & Path.Combine(station.Folder, "missing.cls") & "</Filename><Hour>11</Hour><Index>1</Index>") &
                 "</ScheduleItems></MyriadSimpleScheduler>")
             Dim settings As New AutoPlayerSettings With {.Filename = station.ScheduleFile}
@@ -83,6 +84,18 @@ Public Class ScheduleTests
             Assert.Contains("none.xml", settings.mstrLastError)
             Assert.Single(Schedule())
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub Clone_CopiesTitleAndArtistTextAsItIs_AndANothingTitleAsEmpty()
+        Dim item = Station.NewItem(36000, StartType.Fixed, 1, 3, 101)
+        item.Title = Nothing
+        item.Artist = "東京事変 🎸 Ørjan"
+
+        Dim copy As AutoPlayerItem = item.Clone()
+
+        Assert.Equal("", copy.Title)
+        Assert.Equal("東京事変 🎸 Ørjan", copy.Artist)
     End Sub
 
     <Fact>
@@ -173,9 +186,8 @@ Public Class ScheduleTests
             Assert.Equal({36000, 36060, 36062, 36122}, Starts(Schedule()))
             Assert.Equal({1.0, 2, 3, 4}, Schedule().Select(Function(i) i.StartTime.IndexInHour).ToArray())
 
-            Dim move As New UIDrag With {.Action = UIDrag.DragAction.Move,
+            Dim move As New UIDrag With {.Action = UIDrag.DragAction.Move, .ScheduleItem = third,
                                          .DestinationTime = New AutoPlayerItemTime.ItemTimeDescriptor(TimeSpan.FromSeconds(36060), StartType.PinToPrevious, 2)}
-            move.SetScheduleItem(third)
             Schedule().MoveItemAsync(move).Wait()
 
             Assert.Equal({fixedItem, third, inserted, second}, Schedule().ToArray())
