@@ -24,7 +24,6 @@ Public Class UIDrag
     Private mItemType As AutoPlayerItem.ItemTypeEnum
     Private mUIPoint As Point
     Private mUIDragStart As Point
-    Private _scheduleItem As AutoPlayerItem
     Public Property UIDragStart As Point
         Get
             Return mUIDragStart
