@@ -116,7 +116,7 @@ Namespace Connections.Responses
         ''' returned object changes it for every other holder.
         ''' </summary>
         Private Shared _trueResult As New BooleanResult(True)
-        Private Shared _falseResult As New BooleanResult(True)
+        Private Shared _falseResult As New BooleanResult(False)
 
         ''' <summary>
         ''' Messages and value are reset on every call, so earlier changes by a holder are
