@@ -356,7 +356,7 @@ Public Class AutoPlayerEngine
         AddHandler mPlayTimer.Elapsed, AddressOf EngineTick
 
         ' initialise current hour to detect hour change
-        mCurrentHour = Int(SecondInWeek(Now) / 3600)
+        mCurrentHour = Int(SecondInWeek(Now) / HOUR_IN_SEC)
     End Sub
 
     ''' <summary>Replaces OCP tags with corresponding metadata</summary>

@@ -54,8 +54,8 @@ Public Class AutoPlayerItemTime
         If SecondInWeek < 0 Then
             SecondInWeek = 0
         ElseIf SecondInWeek > modAutoPlayer5.SecondsInWeek Then
-            ' 60 * (10080 - 1) = 604740 seconds, the start of the last minute of the week.
-            SecondInWeek = 60 * ((60 * 24 * 7) - 1)
+            ' 604740 seconds, the start of the last minute of the week.
+            SecondInWeek = modAutoPlayer5.SecondsInWeek - 60
         End If
         mStartTime = TimeSpan.FromSeconds(SecondInWeek)
     End Sub

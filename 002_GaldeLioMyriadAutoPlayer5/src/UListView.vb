@@ -5,8 +5,7 @@ Imports GaldeLio.MyriadMediaEngineCore5
 
 Public Class UListView
     ''' <summary>
-    ''' PositionControls and RecreateControls step by a literal 92, this height plus a 2 pixel gap;
-    ''' changing one needs the other.
+    ''' The height of an item control; each takes this height plus a 2 pixel gap in its day column.
     ''' </summary>
     Const C_ITEMHEIGHT As Integer = 90
 
@@ -451,7 +450,7 @@ Public Class UListView
                         ctlItem.Invalidate()
 
                         ' --- calculate the next top position
-                        iTopPos += 90 + 2 ' --- including a 2 pixel gap between items .. the height is hardcoded to 90 at the moment
+                        iTopPos += C_ITEMHEIGHT + 2 ' --- including a 2 pixel gap between items
 
                         ' --- Exit the inner loog to speed up the processing
                         Exit For
@@ -518,7 +517,7 @@ Public Class UListView
                         AddHandler .MouseMove, AddressOf ItemMouseMove
 
                         ' --- Calculate the top pos for the next item
-                        iTempTopPos += 92 ' --- including a 2 pixel gap between items .. the height is hardcoded to 90 at the moment
+                        iTempTopPos += C_ITEMHEIGHT + 2 ' --- including a 2 pixel gap between items
                     End With
                 End If
             Next
