@@ -162,22 +162,22 @@ Public Class AutoPlayerItemTime
     ''' Hours are hour-of-day and wrap at 24. An empty or unrecognised Format gives HH:MM:SS.
     ''' </summary>
     Public Overloads Function ToString(Optional ByRef Format As String = "") As String
-        Dim s As String = CInt(Int(SecondInWeek / HOUR_IN_SEC) Mod 24).ToString("D2")
-        Dim M As String = CInt(Int((SecondInWeek Mod HOUR_IN_SEC) / 60)).ToString("D2")
+        Dim hours As String = CInt(Int(SecondInWeek / HOUR_IN_SEC) Mod 24).ToString("D2")
+        Dim minutes As String = CInt(Int((SecondInWeek Mod HOUR_IN_SEC) / 60)).ToString("D2")
         Dim seconds As String = Int(SecondInWeek Mod HOUR_IN_SEC Mod 60).ToString("D2")
 
         If StrComp(Format, "HH:MM:SS") = 0 Then
-            Return String.Format("{0}:{1}:{2}", s, M, seconds)
+            Return String.Format("{0}:{1}:{2}", hours, minutes, seconds)
         ElseIf StrComp(Format, "HH:MM") = 0 Then
-            Return String.Format("{0}:{1}", s, M)
+            Return String.Format("{0}:{1}", hours, minutes)
         ElseIf StrComp(Format, "MM:SS") = 0 Then
-            Return String.Format("{0}:{1}", M, seconds)
+            Return String.Format("{0}:{1}", minutes, seconds)
         ElseIf StrComp(Format, "DDD HH:MM") = 0 Then
-            Return DayOfWeekString & " " & String.Format("{0}:{1}", s, M)
+            Return DayOfWeekString & " " & String.Format("{0}:{1}", hours, minutes)
         ElseIf StrComp(Format, "DDD HH:MM:SS") = 0 Then
-            Return DayOfWeekString & " " & String.Format("{0}:{1}:{2}", s, M, seconds)
+            Return DayOfWeekString & " " & String.Format("{0}:{1}:{2}", hours, minutes, seconds)
         Else
-            Return String.Format("{0}:{1}:{2}", s, M, seconds)
+            Return String.Format("{0}:{1}:{2}", hours, minutes, seconds)
         End If
     End Function
 

@@ -127,12 +127,12 @@ Public Class AutoPlayerSettings
         Catch ex As Exception
             ' Static keeps the time across calls and starts at DateTime.MinValue, so the first
             ' failure always shows a message. Further failures within 5 minutes are only logged.
-            Static et As DateTime
+            Static lastMessageTime As DateTime
             Dim s As String = "Error: " & ex.Message
             Append(s, DebugMode.Normal, DebugIndent.None)
-            If DateDiff(DateInterval.Minute, et, Now) > 5 Then
+            If DateDiff(DateInterval.Minute, lastMessageTime, Now) > 5 Then
                 MsgBox("There was a problem saving the schedule which was reported as:" & StrDup(2, Environment.NewLine) & ex.Message, MsgBoxStyle.Exclamation, My.Application.Info.Title)
-                et = Now
+                lastMessageTime = Now
             End If
             Write = -1
         End Try
@@ -309,7 +309,7 @@ Public Class AutoPlayerSettings
                             Else
                                 bValidated = False
                             End If
-                        Catch exCopy As Exception
+                        Catch ex As Exception
                             bValidated = False
 
                         End Try

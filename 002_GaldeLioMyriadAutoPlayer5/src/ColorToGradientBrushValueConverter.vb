@@ -62,8 +62,8 @@ Public Class ColorToGradientBrushValueConverter
                     ' Darker shade: Color.Multiply scales each scRGB channel by 0.75, so a channel
                     ' at 1.0 becomes 0.75. Alpha is then forced to opaque, so translucent inputs
                     ' still give solid edges.
-                    Dim value1 As Color = Color.Multiply(color, 0.75F)
-                    value1.A = 255
+                    Dim darkColor As Color = Color.Multiply(color, 0.75F)
+                    darkColor.A = 255
                     Select Case type
                         Case GradientType.SimpleSweep
                             ' Diagonal sweep from the full colour at top-left to the darker shade
@@ -71,27 +71,27 @@ Public Class ColorToGradientBrushValueConverter
                             .StartPoint = New Point(0, 0)
                             .EndPoint = New Point(1, 1)
                             .GradientStops.Add(New GradientStop(color, 0))
-                            .GradientStops.Add(New GradientStop(value1, 1))
+                            .GradientStops.Add(New GradientStop(darkColor, 1))
                         Case GradientType.CenterHighlight
                             ' Vertical: dark at the top and bottom edges, full colour at the
                             ' middle.
                             .StartPoint = New Point(0.5, 0)
                             .EndPoint = New Point(0.5, 1)
-                            .GradientStops.Add(New GradientStop(value1, 0))
+                            .GradientStops.Add(New GradientStop(darkColor, 0))
                             .GradientStops.Add(New GradientStop(color, 0.5))
-                            .GradientStops.Add(New GradientStop(value1, 1))
+                            .GradientStops.Add(New GradientStop(darkColor, 1))
                         Case Else
                             .StartPoint = New Point(0.5, 0)
                             .EndPoint = New Point(0.5, 1)
                             ' Half-brightness at the very edges, with the 0.75 shade just inside
                             ' at 0.1 and 0.9.
-                            Dim value2 As Color = Color.Multiply(color, 0.5F)
-                            value2.A = 255
-                            .GradientStops.Add(New GradientStop(value2, 0))
-                            .GradientStops.Add(New GradientStop(value1, 0.1))
+                            Dim darkerColor As Color = Color.Multiply(color, 0.5F)
+                            darkerColor.A = 255
+                            .GradientStops.Add(New GradientStop(darkerColor, 0))
+                            .GradientStops.Add(New GradientStop(darkColor, 0.1))
                             .GradientStops.Add(New GradientStop(color, 0.5))
-                            .GradientStops.Add(New GradientStop(value1, 0.9))
-                            .GradientStops.Add(New GradientStop(value2, 1))
+                            .GradientStops.Add(New GradientStop(darkColor, 0.9))
+                            .GradientStops.Add(New GradientStop(darkerColor, 1))
                     End Select
 
                 End With

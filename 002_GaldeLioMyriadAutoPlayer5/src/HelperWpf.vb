@@ -347,19 +347,19 @@ Friend Module HelperWpf
 		Dim propertiesOfViewModelClass As IList(Of PropertyInfo) = New List(Of PropertyInfo)(owner.[GetType]().GetProperties())
 		For Each propertyInfo As PropertyInfo In propertiesOfViewModelClass
 			If propertyInfo.PropertyType.IsSubclassOf(GetType(DelegateCommandBase)) Then
-				Dim commandPropertyInfo = DirectCast(propertyInfo.GetValue(owner, Nothing),
+				Dim command = DirectCast(propertyInfo.GetValue(owner, Nothing),
 																					 DelegateCommandBase)
-				If commandPropertyInfo IsNot Nothing Then
+				If command IsNot Nothing Then
 					Try
 						' A DispatcherObject owner has the event queued on its dispatcher so
 						' handlers run on its thread. Other owners raise it synchronously on the
 						' calling thread.
 						If TypeOf owner Is DispatcherObject Then
 							owner.Dispatcher.BeginInvoke(Sub()
-															 commandPropertyInfo.RaiseCanExecuteChanged()
+															 command.RaiseCanExecuteChanged()
 														 End Sub)
 						Else
-							commandPropertyInfo.RaiseCanExecuteChanged()
+							command.RaiseCanExecuteChanged()
 						End If
 					Catch ex As Exception
 					End Try

@@ -7,13 +7,13 @@ Public Class MultiBooleanToVisibilityConverter
     Implements System.Windows.Data.IMultiValueConverter
 
     Public Function Convert(values() As Object, targetType As Type, parameter As Object, culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IMultiValueConverter.Convert
-        Dim bb = True
+        Dim allTrue = True
         For Each o In values
             If TypeOf o Is Boolean Then
-                bb = bb AndAlso CBool(o)
+                allTrue = allTrue AndAlso CBool(o)
             End If
         Next
-        If bb = _SetVisibilityWhenTrue Then
+        If allTrue = _SetVisibilityWhenTrue Then
             Return _Visibility
         Else
             Return _InVisibility

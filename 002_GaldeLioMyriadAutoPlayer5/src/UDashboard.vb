@@ -217,8 +217,8 @@ Public Class UDashboard
 
         Dim thisItems As List(Of AutoPlayerItem) = AutoPlayerGlobal.ScheduleItems.GetTodaysItems
         Dim strTitle, strStatus As String
-        For Each AutoPlayerItem As AutoPlayerItem In thisItems
-            If AutoPlayerItem.PlayedStatus = AutoPlayerItem.ItemPlayStateEnum.Playing Then
+        For Each scheduleItem As AutoPlayerItem In thisItems
+            If scheduleItem.PlayedStatus = AutoPlayerItem.ItemPlayStateEnum.Playing Then
                 ' An item marked Playing needs SetEngine to have been called, since the engine
                 ' state is read here.
                 If mEngine.State = AutoPlayerEngine.PlayerStateEnum.Paused Then
@@ -227,17 +227,17 @@ Public Class UDashboard
                     strStatus = "NOW PLAYING"
                 End If
             Else
-                strStatus = AutoPlayerItem.PlayedStatus.ToString
+                strStatus = scheduleItem.PlayedStatus.ToString
             End If
 
-            Dim Description = GetTitle(AutoPlayerItem)
+            Dim Description = GetTitle(scheduleItem)
             strTitle = Description
 
             Dim lvwNew As ListViewItem
-            lvwNew = lvwItems.Items.Add(AutoPlayerItem.StartTime.ToString("HH:MM:SS"))
+            lvwNew = lvwItems.Items.Add(scheduleItem.StartTime.ToString("HH:MM:SS"))
             lvwNew.SubItems.Add(strTitle)
             lvwNew.SubItems.Add(strStatus)
-        Next AutoPlayerItem 'next item in list
+        Next scheduleItem 'next item in list
         lvwItems.ResumeLayout()
 
         ___BRDebug.ExitMethod()
@@ -266,13 +266,13 @@ Public Class UDashboard
     Private Sub lvwItems_SizeChanged(sender As Object, e As EventArgs) Handles lvwItems.SizeChanged
         ' Example: client width 500 with a 17 px scrollbar gives 473, so the columns are 95, 284
         ' and 95.
-        Dim Width As Integer = lvwItems.ClientRectangle.Width - SystemInformation.VerticalScrollBarWidth - 10
+        Dim listWidth As Integer = lvwItems.ClientRectangle.Width - SystemInformation.VerticalScrollBarWidth - 10
 
         If lvwItems.Columns.Count >= 3 Then
 
-            lvwItems.Columns.Item(0).Width = CInt(Width * 0.2)
-            lvwItems.Columns.Item(1).Width = CInt(Width * 0.6)
-            lvwItems.Columns.Item(2).Width = CInt(Width * 0.2)
+            lvwItems.Columns.Item(0).Width = CInt(listWidth * 0.2)
+            lvwItems.Columns.Item(1).Width = CInt(listWidth * 0.6)
+            lvwItems.Columns.Item(2).Width = CInt(listWidth * 0.2)
         End If
 
     End Sub

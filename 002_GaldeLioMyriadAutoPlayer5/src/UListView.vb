@@ -204,17 +204,17 @@ Public Class UListView
 
         ' On Error Resume Next skips a failing panel and places the rest.
         For iDay As Integer = 0 To 6
-            Dim mDayPanel As Panel = mDayPanels(iDay)
+            Dim dayPanel As Panel = mDayPanels(iDay)
             If iDay = 0 Then
-                mDayPanel.Left = 0
+                dayPanel.Left = 0
             Else
                 ' Each header starts at the previous column's right edge and takes one column's
                 ' width.
-                mDayPanel.Left = mLinePositions(iDay - 1)
+                dayPanel.Left = mLinePositions(iDay - 1)
             End If
-            mDayPanel.Width = mLinePositions(0)
+            dayPanel.Width = mLinePositions(0)
             ' Headers are raised above pnlView on every paint.
-            mDayPanel.BringToFront()
+            dayPanel.BringToFront()
         Next
     End Sub
 
@@ -388,7 +388,7 @@ Public Class UListView
         End If
     End Sub
 
-    Private Sub UWeekViewContainer_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub UListView_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         pnlView.BringToFront()
         UListView_Resize(sender, e)
         mbLoaded = True

@@ -22,9 +22,9 @@ Module modWinFormsGraphics
             Else
                 ' DoubleBuffered is Protected on Control, so it is reached through non-public
                 ' reflection.
-                Dim _ControlPropertyInfo As PropertyInfo = ctl.GetType().GetProperty("DoubleBuffered", BindingFlags.Instance Or BindingFlags.NonPublic)
-                If _ControlPropertyInfo IsNot Nothing Then
-                    _ControlPropertyInfo.SetValue(ctl, enable, Nothing)
+                Dim doubleBufferedProperty As PropertyInfo = ctl.GetType().GetProperty("DoubleBuffered", BindingFlags.Instance Or BindingFlags.NonPublic)
+                If doubleBufferedProperty IsNot Nothing Then
+                    doubleBufferedProperty.SetValue(ctl, enable, Nothing)
                 End If
             End If
         Catch ex As Exception

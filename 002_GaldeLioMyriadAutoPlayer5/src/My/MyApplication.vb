@@ -538,9 +538,9 @@ Partial Friend Class MyApplication
 
         Me.MainSplash.SetCurrentAction("Checking for database...")
         Dim FileLocations As SharedSettings.FileLocationsClass = AutoPlayerGlobal.MyriadSharedSettings.FileLocations
-        Dim mDatabaseName As String = ""
+        Dim databaseName As String = ""
 
-        If String.IsNullOrWhiteSpace(mDatabaseName) Then
+        If String.IsNullOrWhiteSpace(databaseName) Then
 
             ' Priority 1 - did the user specify a database name on the command line?
 
@@ -551,24 +551,24 @@ Partial Friend Class MyApplication
                 ' A command-line database that doesn't exist is skipped without a message, and
                 ' selection falls through to the next priority.
                 If DatabaseFn.CheckDatabaseExists(FileLocations.SqlConnectionSettings.ConnectionString, commandLineDatabase, False) Then
-                    mDatabaseName = commandLineDatabase
+                    databaseName = commandLineDatabase
                 End If
             End If
         End If
 
         ' priority 2 - use InitialDatabase from PlayoutSettings if so configured
 
-        If String.IsNullOrWhiteSpace(mDatabaseName) Then
+        If String.IsNullOrWhiteSpace(databaseName) Then
 
             ' InitialDatabase is not checked for existence here. If it cannot be opened, startup
             ' is cancelled when the database is opened below.
             If AutoPlayerGlobal.MyriadPlayoutSettings.Startup.AutoOpenDatabase Then
-                mDatabaseName = AutoPlayerGlobal.MyriadPlayoutSettings.Startup.InitialDatabase
+                databaseName = AutoPlayerGlobal.MyriadPlayoutSettings.Startup.InitialDatabase
             End If
 
         End If
 
-        If String.IsNullOrWhiteSpace(mDatabaseName) Then
+        If String.IsNullOrWhiteSpace(databaseName) Then
 
             Dim databaseList = Databases.ReadAllDatabaseDescriptions(FileLocations.SqlConnectionSettings.ConnectionString, DatabaseDescription.DatabaseTypeEnum.Myriad, 2, True)
 
@@ -595,13 +595,13 @@ Partial Friend Class MyApplication
             ElseIf databaseList IsNot Nothing AndAlso databaseList.Count = 1 Then
                 ' With exactly one database, it is used without asking. With two or more and no
                 ' earlier choice, the user is asked.
-                mDatabaseName = databaseList(0).DBName
+                databaseName = databaseList(0).DBName
 
             End If
 
         End If
 
-        If mDatabaseName = "" Then
+        If databaseName = "" Then
 
             Me.MainSplash.TopMost = False
             Me.MainSplash.SetCurrentAction("Asking user to select database...")
@@ -609,13 +609,13 @@ Partial Friend Class MyApplication
             ' preselected.
             Dim selectDatabaseParams As New SelectDatabaseParams() With {.SelectedDatabase = My.Settings.LastDatabase, .AllowEditing = False}
 
-            mDatabaseName = SelectDatabaseWindow.Show(DirectCast(Me.MainSplash.Dialog, FrameworkElement),
+            databaseName = SelectDatabaseWindow.Show(DirectCast(Me.MainSplash.Dialog, FrameworkElement),
                                                 FileLocations.SqlConnectionSettings.ConnectionString,
                                                 DatabaseDescription.DatabaseTypeEnum.Myriad,
                                                 "Select database", selectDatabaseParams)
 
             ' Cancelling the database dialog cancels startup.
-            If mDatabaseName = "" Then
+            If databaseName = "" Then
                 DebugText = "User didn't select a database"
                 BRDebug.ExitMethod(DebugText)
                 Me.MainSplash.Dialog.Close()
@@ -625,15 +625,15 @@ Partial Friend Class MyApplication
 
         End If
 
-        Me.MainSplash.SetCurrentAction($"Connecting to database '{mDatabaseName}'...")
+        Me.MainSplash.SetCurrentAction($"Connecting to database '{databaseName}'...")
         AutoPlayerGlobal.MyriadDatabase = New MyriadDatabase(Nothing, AutoPlayerGlobal.MyriadSharedSettings.FileLocations)
 
         With AutoPlayerGlobal.MyriadDatabase
 
-            Me.MainSplash.SetCurrentAction($"Opening database '{mDatabaseName}'...")
+            Me.MainSplash.SetCurrentAction($"Opening database '{databaseName}'...")
 
             ' Waited for as the media engine above.
-            Dim result As Boolean = Task.Run(Function() .OpenDatabaseAsync(mDatabaseName, AutoPlayerGlobal.MyriadSharedSettings.FileLocations.SqlConnectionSettings.ConnectionString, True, False)).GetAwaiter().GetResult()
+            Dim result As Boolean = Task.Run(Function() .OpenDatabaseAsync(databaseName, AutoPlayerGlobal.MyriadSharedSettings.FileLocations.SqlConnectionSettings.ConnectionString, True, False)).GetAwaiter().GetResult()
 
             If result = False Then
                 DebugText = "Failed to Open the Myriad Database"
@@ -644,7 +644,7 @@ Partial Friend Class MyApplication
             End If
 
             ' LastDatabase is recorded only after the database has opened successfully.
-            My.Settings.LastDatabase = mDatabaseName
+            My.Settings.LastDatabase = databaseName
             FileLocations = Nothing
 
             '--------------------------------------------------------------------------
