@@ -28,9 +28,7 @@ Friend Class AboutWindow
 
     Public Function GetInformationalVersion(myAssembly As Assembly) As String
 
-        Dim myVersionInfo As FileVersionInfo
-        myVersionInfo = FileVersionInfo.GetVersionInfo(myAssembly.Location)
-        Return myVersionInfo.ProductVersion
+        Return FileVersionInfo.GetVersionInfo(myAssembly.Location).ProductVersion
 
     End Function
 

@@ -101,10 +101,8 @@ Public Class AutoPlayerEngine
             mPlayer = MediaPlayer
             Dim sBaseDDF As String = MyriadDatabase.FileLocations.AutoPlayer
             Dim sDir As String = sBaseDDF
-            Dim sMsg As String
             If My.Computer.FileSystem.DirectoryExists(sDir) = False Then
-                sMsg = "Creating AutoPlayer directory"
-                Append(sMsg, DebugMode.Normal, DebugIndent.None)
+                Append("Creating AutoPlayer directory", DebugMode.Normal, DebugIndent.None)
                 Try
                     Directory.CreateDirectory(sDir)
                 Catch ex As Exception
@@ -116,8 +114,7 @@ Public Class AutoPlayerEngine
 
             sDir = Path.Combine(sBaseDDF, "Schedule")
             If My.Computer.FileSystem.DirectoryExists(sDir) = False Then
-                sMsg = "Creating Schedule directory"
-                Append(sMsg, DebugMode.Normal, DebugIndent.None)
+                Append("Creating Schedule directory", DebugMode.Normal, DebugIndent.None)
                 Try
                     Directory.CreateDirectory(sDir)
                 Catch ex As Exception
@@ -129,8 +126,7 @@ Public Class AutoPlayerEngine
 
             sDir = Path.Combine(sBaseDDF, "NowPlaying")
             If My.Computer.FileSystem.DirectoryExists(sDir) = False Then
-                sMsg = "Creating Now Playing directory"
-                Append(sMsg, DebugMode.Normal, DebugIndent.None)
+                Append("Creating Now Playing directory", DebugMode.Normal, DebugIndent.None)
                 Try
                     Directory.CreateDirectory(sDir)
                 Catch ex As Exception
@@ -155,8 +151,7 @@ Public Class AutoPlayerEngine
 
         Catch ex As Exception
             InitialiseAudioDirectories = ReturnCodeEnum.PlayoutSystemError
-            Dim sMsg As String = "InitialiseAudioEngine Error: " & ex.Message
-            Append(sMsg, DebugMode.Normal, DebugIndent.None)
+            Append("InitialiseAudioEngine Error: " & ex.Message, DebugMode.Normal, DebugIndent.None)
         End Try
 
         ExitMethod()
@@ -418,8 +413,7 @@ Public Class AutoPlayerEngine
             strOut = str
         End If
 
-        Dim sDebug As String = "strOut: " & strOut
-        ExitMethod(sDebug)
+        ExitMethod("strOut: " & strOut)
         Return strOut
     End Function
 
@@ -530,8 +524,7 @@ Public Class AutoPlayerEngine
             End If
 
         Catch ex As Exception
-            Dim sMsg As String = "Error: " & ex.Message
-            Append(sMsg, DebugMode.Normal, DebugIndent.None)
+            Append("Error: " & ex.Message, DebugMode.Normal, DebugIndent.None)
 
         End Try
 
@@ -694,21 +687,18 @@ Public Class AutoPlayerEngine
                     Return
                 End If
 
-                Dim sMsg As String = "Reading template file"
-                Append(sMsg, DebugMode.Normal, DebugIndent.None)
+                Append("Reading template file", DebugMode.Normal, DebugIndent.None)
                 Dim sData As String = ""
                 Try
                     sData = File.ReadAllText(sTemplateFilename)
 
                 Catch ex As Exception
-                    sMsg = "Error: " & ex.Message
-                    ExitMethod(sMsg)
+                    ExitMethod("Error: " & ex.Message)
                     Return
                 End Try
 
                 If sData.Trim.Length = 0 Then
-                    sMsg = "Error: Template.htm file is empty"
-                    ExitMethod(sMsg)
+                    ExitMethod("Error: Template.htm file is empty")
                     Return
                 End If
                 sData = ReplaceOCPTags(sData, item)
@@ -774,8 +764,7 @@ Public Class AutoPlayerEngine
                         Try
                             My.Computer.FileSystem.CopyFile(sNoImage, sImageFilename)
                         Catch ex As Exception
-                            sMsg = String.Format("Error copying {0} to {1} : ", sNoImage, sImageFilename) & ex.Message
-                            Append(sMsg, DebugMode.Normal, DebugIndent.None)
+                            Append(String.Format("Error copying {0} to {1} : ", sNoImage, sImageFilename) & ex.Message, DebugMode.Normal, DebugIndent.None)
                         End Try
                     End If
                 End If

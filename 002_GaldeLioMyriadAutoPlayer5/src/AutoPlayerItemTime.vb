@@ -90,7 +90,7 @@ Public Class AutoPlayerItemTime
     Public ReadOnly Property SecondsFromMidnight As Integer
         Get
             ' Strips whole days, so 1 day 02:00:05 gives 7205.
-            Return Int(mStartTime.Subtract(TimeSpan.FromDays(Int(mStartTime.Days))).TotalSeconds)
+            Return Int(mStartTime.Subtract(TimeSpan.FromDays(mStartTime.Days)).TotalSeconds)
         End Get
     End Property
 
@@ -164,7 +164,7 @@ Public Class AutoPlayerItemTime
     Public Overloads Function ToString(Optional ByRef Format As String = "") As String
         Dim hours As String = CInt(Int(SecondInWeek / HOUR_IN_SEC) Mod 24).ToString("D2")
         Dim minutes As String = CInt(Int((SecondInWeek Mod HOUR_IN_SEC) / 60)).ToString("D2")
-        Dim seconds As String = Int(SecondInWeek Mod HOUR_IN_SEC Mod 60).ToString("D2")
+        Dim seconds As String = (SecondInWeek Mod HOUR_IN_SEC Mod 60).ToString("D2")
 
         If StrComp(Format, "HH:MM:SS") = 0 Then
             Return String.Format("{0}:{1}:{2}", hours, minutes, seconds)

@@ -54,7 +54,7 @@ Public Class AutoPlayerSettings
                 Dim nodSecondInHour = New XElement("SecondInHour")
                 ' The start time is split across SecondInHour and Hour. For example, hour 25 with
                 ' second 90 is Monday... day 1, 01:01:30.
-                nodSecondInHour.Add(Val(Item.StartTime.SecondInHour))
+                nodSecondInHour.Add(Item.StartTime.SecondInHour)
                 nodItem.Add(nodSecondInHour)
 
                 Dim nodStartType = New XElement("StartType")
@@ -84,7 +84,7 @@ Public Class AutoPlayerSettings
                 nodItem.Add(nodType)
 
                 Dim nodSecondInHour = New XElement("SecondInHour")
-                nodSecondInHour.Add(Val(Item.StartTime.SecondInHour))
+                nodSecondInHour.Add(Item.StartTime.SecondInHour)
                 nodItem.Add(nodSecondInHour)
 
                 Dim nodStartType = New XElement("StartType")
@@ -128,8 +128,7 @@ Public Class AutoPlayerSettings
             ' Static keeps the time across calls and starts at DateTime.MinValue, so the first
             ' failure always shows a message. Further failures within 5 minutes are only logged.
             Static lastMessageTime As DateTime
-            Dim s As String = "Error: " & ex.Message
-            Append(s, DebugMode.Normal, DebugIndent.None)
+            Append("Error: " & ex.Message, DebugMode.Normal, DebugIndent.None)
             If DateDiff(DateInterval.Minute, lastMessageTime, Now) > 5 Then
                 MsgBox("There was a problem saving the schedule which was reported as:" & StrDup(2, Environment.NewLine) & ex.Message, MsgBoxStyle.Exclamation, My.Application.Info.Title)
                 lastMessageTime = Now
@@ -158,16 +157,14 @@ Public Class AutoPlayerSettings
             schedXmlDoc.Load(mstrFilename)
         Catch ex As Exception
             mstrLastError = ex.Message
-            Dim s As String = "Error: " & mstrLastError
-            ExitMethod(s)
+            ExitMethod("Error: " & mstrLastError)
             Return -1
         End Try
 
         Dim nodSettings = schedXmlDoc.SelectSingleNode("MyriadSimpleScheduler")
         If nodSettings Is Nothing Then
             mstrLastError = "File is not a valid settings file."
-            Dim s As String = "Error: " & mstrLastError
-            ExitMethod(s)
+            ExitMethod("Error: " & mstrLastError)
             Return -1
         End If
 
@@ -178,15 +175,13 @@ Public Class AutoPlayerSettings
         Else
             My.Application.Volume = Range(CInt(Val(nodSettings.InnerText)), 0, 100)
         End If
-        Dim s1 As String = "Read Volume:" & My.Application.Volume
-        Append(s1, DebugMode.Normal, DebugIndent.None)
+        Append("Read Volume:" & My.Application.Volume, DebugMode.Normal, DebugIndent.None)
 
 
         Dim nodScheduleItems = schedXmlDoc.SelectNodes("MyriadSimpleScheduler/ScheduleItems/Item")
         If nodScheduleItems Is Nothing Then
             mstrLastError = "File does not contain any items"
-            Dim s As String = "Error: " & mstrLastError
-            ExitMethod(s)
+            ExitMethod("Error: " & mstrLastError)
             Return -1
         End If
 

@@ -88,7 +88,7 @@ Partial Class AutoPlayerSettingsWindow
 
     End Enum
 
-    Private ReadOnly _WindowWatcher As Object = New GaldeLio.Common5.Metrics.WindowWatcher(Me)
+    Private ReadOnly _WindowWatcher As New GaldeLio.Common5.Metrics.WindowWatcher(Me)
 
     ' The tabs' DataContext (the XAML's DataProvider resource), joined to this window's settings.
     Private _DataProvider As AutoPlayerSettingsDataProvider

@@ -102,8 +102,7 @@ Public Class ColorToGradientBrushValueConverter
         Else
             ' Non-Color values throw rather than return UnsetValue, so a wrongly bound property
             ' surfaces as an exception.
-            Dim type2 = value.GetType
-            Throw New InvalidOperationException("Unsupported type [" & type2.Name & "]")
+            Throw New InvalidOperationException("Unsupported type [" & value.GetType.Name & "]")
         End If
 
     End Function

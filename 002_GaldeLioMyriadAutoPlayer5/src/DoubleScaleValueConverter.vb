@@ -19,7 +19,7 @@ Public Class DoubleScaleValueConverter
 
         ' A numeric parameter goes through IsNumeric and CDbl, which use the current culture. The
         ' string forms below parse with the invariant culture.
-        If IsNumeric(CObj(parameter)) Then
+        If IsNumeric(parameter) Then
             Dim dScale As Double = CDbl(parameter)
             Return db * dScale
         Else

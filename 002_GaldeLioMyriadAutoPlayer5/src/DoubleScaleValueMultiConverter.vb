@@ -25,9 +25,7 @@ Public Class DoubleScaleValueMultiConverter
 
         For i = 1 To values.Count - 1
             If IsNumeric(values(i)) Then
-                Dim Dp As Double = 0
-                Dp = CDbl(values(i))
-                dV = dV * Dp
+                dV = dV * CDbl(values(i))
             End If
         Next
         Return dV

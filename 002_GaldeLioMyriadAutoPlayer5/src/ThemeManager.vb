@@ -9,16 +9,11 @@ Public Class ThemeManager
         ' Create a new list of themes
         Dim themes As New List(Of ITheme)
 
-        Dim blue = New Blue
-        Dim red = New Red
-        Dim toffee = New Toffee
-        Dim green = New Green
-
         ' Add themes to the list
-        themes.Add(blue)
-        themes.Add(red)
-        themes.Add(toffee)
-        themes.Add(green)
+        themes.Add(New Blue)
+        themes.Add(New Red)
+        themes.Add(New Toffee)
+        themes.Add(New Green)
 
         Return themes
     End Function

@@ -39,9 +39,8 @@ Public NotInheritable Class TimeSpanSecondsConverter
 
     Public Function Convert(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As CultureInfo) As Object Implements IValueConverter.Convert
         If TypeOf value Is TimeSpan Then
-            Dim [to] As TimeSpan = CType(value, TimeSpan)
             ' TotalSeconds is a Double, e.g. 1 minute 30.5 seconds gives 90.5.
-            Return [to].TotalSeconds
+            Return CType(value, TimeSpan).TotalSeconds
         Else
             ' Nothing becomes 0. Non-numeric values throw.
             Return CType(value, Single)

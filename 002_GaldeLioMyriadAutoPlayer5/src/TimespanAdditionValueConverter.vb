@@ -24,14 +24,10 @@ Friend Class TimeSpanAdditionValueConverter
 
         For i = 1 To values.Count - 1
             If (TypeOf values(i) Is TimeSpan) Then
-                Dim tP As Long = 0
-                tP = CType(values(i), TimeSpan).Ticks
-                tT = tT + tP
+                tT = tT + CType(values(i), TimeSpan).Ticks
             End If
         Next
-        Dim tR As TimeSpan = TimeSpan.FromTicks(tT)
-
-        Return tR
+        Return TimeSpan.FromTicks(tT)
     End Function
 
     Function ConvertBack(value As Object, targetTypes() As Type, parameter As Object, culture As CultureInfo) As Object() Implements System.Windows.Data.IMultiValueConverter.ConvertBack

@@ -25,9 +25,7 @@ Friend Class TimeSpanSubtractionValueConverter
 
         For i = 1 To values.Count - 1
             If (TypeOf values(i) Is TimeSpan) Then
-                Dim tP As Long = 0
-                tP = CType(values(i), TimeSpan).Ticks
-                tT = tT - tP
+                tT = tT - CType(values(i), TimeSpan).Ticks
             End If
         Next
         Dim tR As TimeSpan = TimeSpan.FromTicks(tT)

@@ -120,7 +120,7 @@ Public Class UDashboard
             mEngine.Volume = trackVolume.Value
         End If
         My.Application.Volume = trackVolume.Value
-        lblVolume.Text = Val(trackVolume.Value) & "%"
+        lblVolume.Text = trackVolume.Value & "%"
         RaiseEvent VolumeChanged(sender, New VolumeChangedEventArgs)
     End Sub
 
@@ -230,8 +230,7 @@ Public Class UDashboard
                 strStatus = scheduleItem.PlayedStatus.ToString
             End If
 
-            Dim Description = GetTitle(scheduleItem)
-            strTitle = Description
+            strTitle = GetTitle(scheduleItem)
 
             Dim lvwNew As ListViewItem
             lvwNew = lvwItems.Items.Add(scheduleItem.StartTime.ToString("HH:MM:SS"))

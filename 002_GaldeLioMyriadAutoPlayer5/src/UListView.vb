@@ -501,7 +501,7 @@ Public Class UListView
                     With item
                         ' --- Is this the correct position ?
                         ' --- Starting to adjust fot the first day offest in the new panel display
-                        .Left = Int(itemSchedule.StartTime.DayOfWeek * mLinePositions(0)) + 2
+                        .Left = itemSchedule.StartTime.DayOfWeek * mLinePositions(0) + 2
                         .Top = iTempTopPos
                         .Height = C_ITEMHEIGHT
                         .Width = mLinePositions(0) - 4

@@ -169,9 +169,7 @@ Partial Friend Class MyApplication
     ''' </summary>
     Private Sub MyApplication_NetworkAvailabilityChanged(sender As Object, e As Devices.NetworkAvailableEventArgs) Handles Me.NetworkAvailabilityChanged
 
-        Dim DebugText As String = "**** Network Availability changed to --" & e.IsNetworkAvailable.ToString().ToUpper() & "--"
-
-        BRDebug.Append(DebugText, DebugMode.Normal, DebugIndent.None)
+        BRDebug.Append("**** Network Availability changed to --" & e.IsNetworkAvailable.ToString().ToUpper() & "--", DebugMode.Normal, DebugIndent.None)
 
     End Sub
 
@@ -184,8 +182,7 @@ Partial Friend Class MyApplication
         Catch ex As Exception
             ' Caught so that a failure while reporting the fatal error does not raise another
             ' unhandled exception.
-            Dim DebugText As String = "EXCEPTION in unhandled exception handler! : " & ex.Message
-            BRDebug.Append(DebugText, DebugMode.Normal, DebugIndent.None)
+            BRDebug.Append("EXCEPTION in unhandled exception handler! : " & ex.Message, DebugMode.Normal, DebugIndent.None)
         End Try
         ' Always ends the application after an unhandled exception, even if logging or the message
         ' box failed.
@@ -269,8 +266,7 @@ Partial Friend Class MyApplication
         ' Debug output is initialised before the first Append below.
         BRDebug.InitDebug("", e.CommandLine.ToList(), ShowDebugValue)
 
-        Dim DebugText As String = "---------------- Application Started ----------------"
-        BRDebug.Append(DebugText, DebugMode.Normal, DebugIndent.None)
+        BRDebug.Append("---------------- Application Started ----------------", DebugMode.Normal, DebugIndent.None)
 
         GetDayOfWeekNames()
 
@@ -437,8 +433,7 @@ Partial Friend Class MyApplication
 
                 ' Cancelling the profile choice closes the splash and cancels startup.
                 If String.IsNullOrWhiteSpace(selectedProfileName) Then
-                    DebugText = "No profile selected"
-                    BRDebug.ExitMethod(DebugText)
+                    BRDebug.ExitMethod("No profile selected")
                     Me.MainSplash.Dialog.Close()
                     e.Cancel = True
                     Exit Sub
@@ -484,8 +479,7 @@ Partial Friend Class MyApplication
             Dim editProfileResult = Me.mWindowsApplication.Dispatcher.Invoke(DirectCast(Function() (New AutoPlayerSettingsWindow(profileName, AutoPlayerSettingsWindow.DisplaySettingsFlags.Normal).ShowDialog), Func(Of Boolean?)))
 
             If editProfileResult <> True Then
-                DebugText = "failed to SharedSettings.LoadProfile"
-                BRDebug.ExitMethod(DebugText)
+                BRDebug.ExitMethod("failed to SharedSettings.LoadProfile")
                 Me.MainSplash.Dialog.Close()
                 e.Cancel = True
                 Exit Sub
@@ -499,8 +493,7 @@ Partial Friend Class MyApplication
                    loadResult <> SharedSettings.LoadSettingsResultEnum.SuccessAfterLoadProfileImportedSuccessfully AndAlso
                    loadResult <> SharedSettings.LoadSettingsResultEnum.SuccessAfterLoadProfileCreatedNewDefaultProfile Then
 
-                    DebugText = "failed to SharedSettings.LoadProfile after user edit"
-                    BRDebug.ExitMethod(DebugText)
+                    BRDebug.ExitMethod("failed to SharedSettings.LoadProfile after user edit")
                     Me.MainSplash.Dialog.Close()
                     e.Cancel = True
                     Exit Sub
@@ -524,8 +517,7 @@ Partial Friend Class MyApplication
         ' wait for this blocked thread.
         Dim mediaEngineStartResult As Boolean = Task.Run(Function() LoadMediaEngineAsync(profileName, MediaEngineCreatePlayer)).GetAwaiter().GetResult()
         If mediaEngineStartResult = False Then
-            DebugText = "failed to load media engine"
-            BRDebug.ExitMethod(DebugText)
+            BRDebug.ExitMethod("failed to load media engine")
             Me.MainSplash.Dialog.Close()
             e.Cancel = True
             Exit Sub
@@ -586,8 +578,7 @@ Partial Friend Class MyApplication
                     MessageBoxButton.OK,
                     MessageBoxImage.Exclamation)
 
-                DebugText = "No databases found"
-                BRDebug.ExitMethod(DebugText)
+                BRDebug.ExitMethod("No databases found")
                 Me.MainSplash.Dialog.Close()
                 e.Cancel = True
                 Exit Sub
@@ -616,8 +607,7 @@ Partial Friend Class MyApplication
 
             ' Cancelling the database dialog cancels startup.
             If databaseName = "" Then
-                DebugText = "User didn't select a database"
-                BRDebug.ExitMethod(DebugText)
+                BRDebug.ExitMethod("User didn't select a database")
                 Me.MainSplash.Dialog.Close()
                 e.Cancel = True
                 Exit Sub
@@ -636,8 +626,7 @@ Partial Friend Class MyApplication
             Dim result As Boolean = Task.Run(Function() .OpenDatabaseAsync(databaseName, AutoPlayerGlobal.MyriadSharedSettings.FileLocations.SqlConnectionSettings.ConnectionString, True, False)).GetAwaiter().GetResult()
 
             If result = False Then
-                DebugText = "Failed to Open the Myriad Database"
-                BRDebug.ExitMethod(DebugText)
+                BRDebug.ExitMethod("Failed to Open the Myriad Database")
                 Me.MainSplash.Dialog.Close()
                 e.Cancel = True
                 Exit Sub
@@ -669,8 +658,7 @@ Partial Friend Class MyApplication
 
             ' A Location ID of 0 is treated as a failure to open the database.
             If locationId = 0 Then
-                DebugText = "Failed to Open the Myriad Database"
-                BRDebug.ExitMethod(DebugText)
+                BRDebug.ExitMethod("Failed to Open the Myriad Database")
                 Me.MainSplash.Dialog.Close()
                 e.Cancel = True
                 Exit Sub
@@ -861,8 +849,7 @@ Partial Friend Class MyApplication
             AutoPlayerGlobal.MyriadDatabase = Nothing
         End If
 
-        Dim DebugText As String = "---------------- Application Closing ----------------"
-        BRDebug.Append(DebugText, DebugMode.Normal, DebugIndent.None)
+        BRDebug.Append("---------------- Application Closing ----------------", DebugMode.Normal, DebugIndent.None)
 
     End Function
 
