@@ -4,7 +4,7 @@ Imports GaldeLio.MyriadAutoPlayer5
 Imports Xunit
 Imports StartType = GaldeLio.MyriadAutoPlayer5.AutoPlayerItemTime.ItemStartType
 
-''' <summary>The main window as start-up shows it (job 2), on the stand-ins, under Xvfb.</summary>
+''' <summary>The main window as start-up shows it, on the stand-ins, under Xvfb.</summary>
 Public Class MainFormTests
 
     ''' <summary>

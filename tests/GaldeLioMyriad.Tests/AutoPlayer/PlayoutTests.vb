@@ -8,8 +8,8 @@ Imports Xunit
 Imports StartType = GaldeLio.MyriadAutoPlayer5.AutoPlayerItemTime.ItemStartType
 
 ''' <summary>
-''' Automatic playout (jobs 9 to 11 and 15), as the main window joins the engine, on the stand-in
-''' player, engine and database, with schedules that start a few seconds from now.
+''' Automatic playout, as the main window joins the engine, on the stand-in player, engine and
+''' database, with schedules that start a few seconds from now.
 ''' </summary>
 Public Class PlayoutTests
 

@@ -3,7 +3,7 @@ Imports GaldeLio.MyriadAutoPlayer5
 Imports Xunit
 Imports StartType = GaldeLio.MyriadAutoPlayer5.AutoPlayerItemTime.ItemStartType
 
-''' <summary>The schedule model and its file (jobs 3 to 7): through AutoPlayerSettings and AutoPlayerItemCollection.</summary>
+''' <summary>The schedule model and its file: through AutoPlayerSettings and AutoPlayerItemCollection.</summary>
 Public Class ScheduleTests
 
     Private Shared Function Schedule() As AutoPlayerItemCollection

@@ -7,9 +7,8 @@ Imports Xunit
 Imports StartType = GaldeLio.MyriadAutoPlayer5.AutoPlayerItemTime.ItemStartType
 
 ''' <summary>
-''' The week schedule editor of the main window (jobs 4 to 6 and 8): drops on a day column and on an
-''' item, deleting, and the item tooltip. Drag and drop is raised by calling the handlers the
-''' framework would call.
+''' The week schedule editor of the main window: drops on a day column and on an item, deleting,
+''' and the item tooltip. Drag and drop is raised by calling the handlers the framework would call.
 ''' </summary>
 Public Class WeekViewTests
 
