@@ -7,7 +7,7 @@ Imports System.Windows.Threading
 ''' </summary>
 Friend Module DispatchService
     ''' <summary>
-    ''' Invoke os wrapper for threadsafety 
+    ''' Invoke as a wrapper for thread safety
     ''' </summary>
     Public Sub Invoke(action As Action)
         ' With no Application, such as during shutdown or in tests, the action runs on the calling
@@ -27,7 +27,7 @@ Friend Module DispatchService
     End Sub
 
     ''' <summary>
-    ''' Invoke os wrapper for threadsafety 
+    ''' Invoke as a wrapper for thread safety
     ''' </summary>
     Public Sub InvokeAsync(action As Action)
         ' Unlike Invoke, with no Application the action is dropped and never runs.
@@ -47,7 +47,7 @@ Friend Module DispatchService
     End Sub
 
     ''' <summary>
-    ''' Invoke os wrapper for threadsafety 
+    ''' Invoke as a wrapper for thread safety
     ''' </summary>
     Public Async Function InvokeAsyncFn(action As Action) As Task
         ' With no Application the action is dropped and the returned task completes at once.
